@@ -340,6 +340,12 @@ Public Class Utilities
         OperationInfo
         ActionVerification
         AdHocTitle
+        CantStartSoftware = AdHocTitle
+        Warning = OperationWarning
+        [Delete] = ActionVerification
+        Critical = OperationFailed
+        [Error] = OperationError
+        Information = OperationInfo
     End Enum
 
     ''' <summary>

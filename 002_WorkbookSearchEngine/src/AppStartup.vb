@@ -13,6 +13,11 @@ Module AppStartup
   Friend ConnectionLabel As String
   Friend ErrorTitle As String
 
+  <STAThread()> _
+  Public Sub Main()
+    RunApplication()
+  End Sub
+
   ''' <summary>
   ''' MAIN ENTRY POINT of application searches Excel Workbooks for phrases.
   ''' </summary>
@@ -143,8 +148,8 @@ Module AppStartup
         End If
       End If
 
-      ' The exit decision uses LicenseDisabled from this run's usage report.
-      If oUsageLogging.LicenseDisabled = True Then
+      ' The exit decision uses the stored answer, replaced by this run's answer when the website responded.
+      If bLicenseIsDisabled = True Then
         sErrorMsg = "The software license for this product has been disabled!"
         ReportLicensingFailure(sErrorMsg, sCustomerInfo, oAppLog)
         Return

@@ -318,13 +318,13 @@ CloseWorkbook:
     Public Function ExecuteAccessQuery(ByVal SQLStatement As String) As DataTable
 
         Dim connString As String = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & ApplicationState.CurrentUser & ";"
-        Dim dbConnect As New System.Data.OleDb.OleDbConnection(connString)
+        Dim dbConnect As New OleDb.OleDbConnection(connString)
         dbConnect.Open()
-        Dim dbCmd As New System.Data.OleDb.OleDbCommand
+        Dim dbCmd As New OleDb.OleDbCommand
         dbCmd.CommandType = CommandType.Text
         dbCmd.Connection = dbConnect
         dbCmd.CommandText = SQLStatement
-        Dim dbDR As System.Data.OleDb.OleDbDataReader = dbCmd.ExecuteReader
+        Dim dbDR As OleDb.OleDbDataReader = dbCmd.ExecuteReader
         Dim dtResults As DataTable = ReadDataReaderToTable(CType(dbDR, IDataReader))
         dbDR.Close()
         dbCmd.Dispose()
@@ -591,8 +591,8 @@ nxt:
     Public Sub ClearRegExMatchLog()
 
         Dim lResults As Integer
-        Dim dbCmd As System.Data.OleDb.OleDbCommand = Nothing
-        Dim dbConnect As System.Data.OleDb.OleDbConnection = Nothing
+        Dim dbCmd As OleDb.OleDbCommand = Nothing
+        Dim dbConnect As OleDb.OleDbConnection = Nothing
 
         Try
             Dim sSQL As String
@@ -611,9 +611,9 @@ nxt:
             End If
 
             sConnString = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & sConfidentialDatabase & ";"
-            dbConnect = New System.Data.OleDb.OleDbConnection(sConnString)
+            dbConnect = New OleDb.OleDbConnection(sConnString)
             dbConnect.Open()
-            dbCmd = New System.Data.OleDb.OleDbCommand
+            dbCmd = New OleDb.OleDbCommand
             dbCmd.CommandType = CommandType.Text
             dbCmd.Connection = dbConnect
             Dim sDelete As String = ""
@@ -645,8 +645,8 @@ nxt:
         'Log details of every regex match in the log table in the confidential database
 
         Dim lResults As Integer
-        Dim dbCmd As System.Data.OleDb.OleDbCommand = Nothing
-        Dim dbConnect As System.Data.OleDb.OleDbConnection = Nothing
+        Dim dbCmd As OleDb.OleDbCommand = Nothing
+        Dim dbConnect As OleDb.OleDbConnection = Nothing
         Dim drMatches As DataRow
         Dim sWorkbook As String
         Dim sMatch As String
@@ -677,9 +677,9 @@ nxt:
             End If
 
             sConnString = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & sConfidentialDatabase & ";"
-            dbConnect = New System.Data.OleDb.OleDbConnection(sConnString)
+            dbConnect = New OleDb.OleDbConnection(sConnString)
             dbConnect.Open()
-            dbCmd = New System.Data.OleDb.OleDbCommand
+            dbCmd = New OleDb.OleDbCommand
             dbCmd.CommandType = CommandType.Text
             dbCmd.Connection = dbConnect
 

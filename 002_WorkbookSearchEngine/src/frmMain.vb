@@ -385,4 +385,387 @@ cleanup:
 
 #End Region
 
+#Region "Form Members"
+
+    Private Sub frmMain_Load(sender As Object, e As EventArgs)
+        ' The library defaults to RegExLibrary.mde in the program's folder.
+        Call SetRegExLibrary(ApplicationState.ApplicationFolder & "\" & ApplicationState.RegExLibraryFileName)
+        ' A form opened behind the licence check has no licence details to show.
+        If ApplicationState.LicenseChecker IsNot Nothing AndAlso ApplicationState.LicenseChecker.ActiveLicense IsNot Nothing Then
+            LicenseInfoTextBox.Text = "User: " & ApplicationState.LicenseChecker.GetUsername & vbNewLine & _
+                                      "Serial Number: " & ApplicationState.LicenseChecker.GetSerialNumber
+            TrialAlertLabel.Visible = ApplicationState.LicenseChecker.IsTrial
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' A running search is asked to stop first; the form closes once the user closes it again.
+    ''' </summary>
+    Private Sub frmMain_FormClosing(sender As Object, e As FormClosingEventArgs)
+        If BackgroundWorker1.IsBusy Then
+            Call CancelButton_Click(sender, e)
+            e.Cancel = True
+        End If
+    End Sub
+
+    Private Sub MatchLinksCheckBox_CheckedChanged(sender As Object, e As EventArgs)
+        ApplicationState.IsResultsVisible = MatchLinksCheckBox.Checked
+    End Sub
+
+    Private Sub ListLinksCheckBox_CheckedChanged(sender As Object, e As EventArgs)
+        ApplicationState.IsGroupSelected = ListLinksCheckBox.Checked
+    End Sub
+
+    Private Sub MatchReferencesCheckBox_CheckedChanged(sender As Object, e As EventArgs)
+        ApplicationState.IsDataLoaded = MatchReferencesCheckBox.Checked
+    End Sub
+
+    Private Sub ListVbaReferencesCheckBox_CheckedChanged(sender As Object, e As EventArgs)
+        ApplicationState.IsExportEnabled = ListVbaReferencesCheckBox.Checked
+    End Sub
+
+    Private Sub MatchPivotSourcesCheckBox_CheckedChanged(sender As Object, e As EventArgs)
+        ApplicationState.IsSearchCancelled = MatchPivotSourcesCheckBox.Checked
+    End Sub
+
+    Private Sub ListPivotSourcesCheckBox_CheckedChanged(sender As Object, e As EventArgs)
+        ApplicationState.IsFilterApplied = ListPivotSourcesCheckBox.Checked
+    End Sub
+
+    Private Sub MatchQueriesCheckBox_CheckedChanged(sender As Object, e As EventArgs)
+        ApplicationState.IsSearchRunning = MatchQueriesCheckBox.Checked
+    End Sub
+
+    Private Sub ListQueriesCheckBox_CheckedChanged(sender As Object, e As EventArgs)
+        ApplicationState.IsRegistered = ListQueriesCheckBox.Checked
+    End Sub
+
+    Private Sub MatchFormulaTextCheckBox_CheckedChanged(sender As Object, e As EventArgs)
+        ApplicationState.IsTrialCopy = MatchFormulaTextCheckBox.Checked
+        ' Unchecking formula matching also clears the one-entry option that depends on it.
+        If MatchFormulaTextCheckBox.Checked = False Then
+            OneEntryOnFormulaMatchCheckBox.Checked = False
+            ApplicationState.IsProcessingBatch = False
+        End If
+    End Sub
+
+    Private Sub OneEntryOnFormulaMatchCheckBox_CheckedChanged(sender As Object, e As EventArgs)
+        ApplicationState.IsProcessingBatch = OneEntryOnFormulaMatchCheckBox.Checked
+        ' Checking the one-entry option turns formula matching on as well.
+        If ApplicationState.IsProcessingBatch = True Then
+            MatchFormulaTextCheckBox.Checked = True
+            ApplicationState.IsTrialCopy = True
+        End If
+    End Sub
+
+    Private Sub FindRootFolderButton_Click(sender As Object, e As EventArgs)
+        If FolderBrowserDialog1.ShowDialog(Me) = DialogResult.OK Then
+            ApplicationState.DefaultGroupName = FolderBrowserDialog1.SelectedPath
+            CurrentTargetTextBox.Text = ApplicationState.DefaultGroupName
+        End If
+    End Sub
+
+    Private Sub FindFileButton_Click(sender As Object, e As EventArgs)
+        OpenFileDialog1.Filter = "Excel Workbooks|*.xls;*.xlsx;*.xlsm"
+        If OpenFileDialog1.ShowDialog(Me) = DialogResult.OK Then
+            ApplicationState.DefaultGroupName = OpenFileDialog1.FileName
+            CurrentTargetTextBox.Text = ApplicationState.DefaultGroupName
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' The typed text is the ad-hoc pattern; the label tells where a listed pattern comes from.
+    ''' </summary>
+    Private Sub RegExPatternsComboBox_TextChanged(sender As Object, e As EventArgs)
+        ApplicationState.SearchText = RegExPatternsComboBox.Text
+        If _adHocPatterns.Contains(RegExPatternsComboBox.Text) Then
+            PatternSourceLabel.Text = "Pattern (saved ad-hoc):"
+        ElseIf _libraryPatterns.Contains(RegExPatternsComboBox.Text) Then
+            PatternSourceLabel.Text = "Pattern (RegEx Library):"
+        Else
+            PatternSourceLabel.Text = "Pattern:"
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' The scans read the stop flag; the worker ends after the current workbook.
+    ''' </summary>
+    Private Sub CancelButton_Click(sender As Object, e As EventArgs)
+        ApplicationState.IsLicenseChecked = True
+        BackgroundWorker1.CancelAsync()
+    End Sub
+
+    Private Sub AutofitColumnsToolStripMenuItem1_Click(sender As Object, e As EventArgs)
+        DataGridView1.AutoResizeColumns(DataGridViewAutoSizeColumnsMode.AllCells)
+    End Sub
+
+    Private Sub AutofitRowsToolStripMenuItem_Click(sender As Object, e As EventArgs)
+        DataGridView1.AutoResizeRows(DataGridViewAutoSizeRowsMode.AllCells)
+    End Sub
+
+    ''' <summary>
+    ''' "C" restores the default column widths, "R" the default row heights, and "" both.
+    ''' </summary>
+    Private Sub ResetGridLayout(ByVal sLayout As String)
+        If sLayout <> "R" Then
+            For Each oColumn As DataGridViewColumn In DataGridView1.Columns
+                oColumn.Width = 100
+            Next
+        End If
+        If sLayout <> "C" Then
+            For Each oRow As DataGridViewRow In DataGridView1.Rows
+                oRow.Height = DataGridView1.RowTemplate.Height
+            Next
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' While a search runs, only Cancel is available.
+    ''' </summary>
+    Private Sub ToggleGUI(ByVal bRunning As Boolean)
+        For Each oControl As Control In TabPage1.Controls
+            oControl.Enabled = Not bRunning
+        Next
+        MenuStrip1.Enabled = Not bRunning
+        ProgressBar1.Enabled = True
+        RunningStatusTextBox.Enabled = True
+        CancelButton.Enabled = bRunning
+        If Not bRunning Then Me.Cursor = Cursors.Default
+    End Sub
+
+    ''' <summary>
+    ''' Prepares a run (counters, results table, patterns, workbooks, Excel) and starts the worker.
+    ''' </summary>
+    Private Sub StartProcessing()
+        Dim o As New clsLibraryEFT.Utilities
+        Dim sMsg As String = ""
+
+        ApplicationState.IsLicenseChecked = False
+        ApplicationState.PageSize = 0
+        ApplicationState.ResultCount = 0
+        ApplicationState.RowsProcessed = 0
+        ApplicationState.EndTicks = 0
+        ApplicationState.PageNumber = 0
+        ApplicationState.TimeoutSeconds = 0
+        ApplicationState.TotalPages = 0
+        ApplicationState.MaxRows = 0
+        ApplicationState.RetryCount = 0
+        ApplicationState.StartTicks = 0
+        ApplicationState.ErrorDetails = ""
+        ApplicationState.IsDebugMode = AdHocPatternRadioButton.Checked
+        ProgressBar1.Value = 0
+        _startTime = Now
+        Call WorkbookReviewer.InitializeResultsTable()
+        BindingSource1.DataSource = ApplicationState.GroupsTable
+
+        If ApplicationState.IsWebsiteReachable Then
+            Call WorkbookReviewer.LoadRegExPatterns()
+        End If
+        ApplicationState.SearchResultsTable = RunPatterns()
+        If ApplicationState.SearchResultsTable.Rows.Count = 0 Then
+            sMsg = "No RegEx pattern selected!"
+        Else
+            sMsg = WorkbookReviewer.CollectInvalidPatterns()
+            If sMsg.Length > 0 Then sMsg = "Invalid RegEx pattern(s):" & vbNewLine & sMsg
+        End If
+
+        _workbookPaths = New Collections.ObjectModel.Collection(Of String)
+        If sMsg.Length = 0 Then
+            If IO.Directory.Exists(ApplicationState.DefaultGroupName) Then
+                For Each sFile As String In IO.Directory.GetFiles(ApplicationState.DefaultGroupName, "*.xl*", IO.SearchOption.AllDirectories)
+                    If {".xls", ".xlsx", ".xlsm"}.Contains(IO.Path.GetExtension(sFile).ToLower) Then _workbookPaths.Add(sFile)
+                Next
+            ElseIf IO.File.Exists(ApplicationState.DefaultGroupName) Then
+                _workbookPaths.Add(ApplicationState.DefaultGroupName)
+            Else
+                sMsg = "Choose a Root Folder or File to search!"
+            End If
+        End If
+        If sMsg.Length > 0 Then
+            Call ToggleGUI(False)
+            o.SystemMessage(sMsg, clsLibraryEFT.Utilities.MsgTitle.Warning, _
+             MessageBoxButtons.OK, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button1, False, "")
+            Exit Sub
+        End If
+
+        If ApplicationState.IsFirstRun Then
+            Call WorkbookReviewer.ClearRegExMatchLog()
+        End If
+
+        ' Excel processes that this run starts are saved, so a later start can end any left behind.
+        ApplicationState.AutomationController = New clsLibraryEFT.AutomationControl
+        With ApplicationState.AutomationController
+            .ControlDBPathAndFile = ApplicationState.ApplicationFolder & "\" & ApplicationState.ControlDatabaseFileName
+            .ControlDBTable = ApplicationState.ProcessIdTableName
+            .ProcessName = ApplicationState.ExcelProcessName
+            Dim oProcessesBefore As ArrayList = .GetRunningProcessList(ApplicationState.ExcelProcessName)
+            _excelApplication = New Microsoft.Office.Interop.Excel.Application
+            .ComparePIDsAndSaveInDB(oProcessesBefore, .GetRunningProcessList(ApplicationState.ExcelProcessName))
+        End With
+        ' Macros stay off while workbooks are opened; the setting is restored at the end.
+        _macroSecurity = _excelApplication.AutomationSecurity
+        _excelApplication.AutomationSecurity = Microsoft.Office.Core.MsoAutomationSecurity.msoAutomationSecurityForceDisable
+
+        RunningStatusTextBox.Text = _workbookPaths.Count & " workbook(s) to review"
+        BackgroundWorker1.RunWorkerAsync()
+    End Sub
+
+    ''' <summary>
+    ''' The run's patterns: the ad-hoc pattern, or the enabled library patterns of the selected groups.
+    ''' </summary>
+    Private Function RunPatterns() As DataTable
+        Dim dtPatterns As DataTable
+        If ApplicationState.IsDebugMode Then
+            dtPatterns = New DataTable
+            dtPatterns.Columns.Add("RegExPattern")
+            dtPatterns.Columns.Add("RegExDescription")
+            If RegExPatternsComboBox.Text.Length > 0 Then dtPatterns.Rows.Add(RegExPatternsComboBox.Text, "Ad-Hoc Pattern")
+            Return dtPatterns
+        End If
+        dtPatterns = WorkbookReviewer.ExecuteAccessQuery("SELECT * FROM qryRegExPatternsWithGroup ORDER BY RegExDescription Asc")
+        Dim bAllGroups As Boolean = RegExGroupsListBox.SelectedItems.Contains(ApplicationState.AllGroupsLabel)
+        For Each drPattern As DataRow In dtPatterns.Select()
+            If Not CBool(drPattern.Item("Enabled")) OrElse Not (bAllGroups OrElse RegExGroupsListBox.SelectedItems.Contains(drPattern.Item("GroupName").ToString)) Then
+                drPattern.Delete()
+            End If
+        Next
+        dtPatterns.AcceptChanges()
+        Return dtPatterns
+    End Function
+
+    Private Sub BackgroundWorker1_ProgressChanged(sender As Object, e As System.ComponentModel.ProgressChangedEventArgs)
+        ProgressBar1.Value = e.ProgressPercentage
+        RunningStatusTextBox.Text = _currentWorkbook
+    End Sub
+
+    Private Sub BackgroundWorker1_RunWorkerCompleted(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs)
+        _excelApplication.AutomationSecurity = _macroSecurity
+        _excelApplication.Quit()
+        WorkbookReviewer.ReleaseComObject(_excelApplication)
+        _excelApplication = Nothing
+        ApplicationState.AutomationController.KillSavedProcessIDs()
+
+        ApplicationState.EndTicks = CLng((Now - _startTime).TotalSeconds)
+        Dim sNote As String = ""
+        If e.Error IsNot Nothing Then
+            sNote = e.Error.Message
+        ElseIf ApplicationState.IsLicenseChecked Then
+            sNote = "Search stopped before all workbooks were reviewed."
+        End If
+        ApplicationState.ErrorDetails = sNote
+        Call WorkbookReviewer.LogSummaryInfo()
+        Call WorkbookReviewer.SaveRegExMatchLog()
+
+        _workbooksProcessed = ApplicationState.RowsProcessed
+        _logEntryCount = ApplicationState.PageSize
+        BindingSource1.DataSource = ApplicationState.GroupsTable
+        WorkbookCountTextBox.Text = _workbooksProcessed.ToString
+        NoteCountTextBox.Text = _logEntryCount.ToString
+        TextBox1.Text = String.Format(SummaryFormat, _workbooksProcessed, ApplicationState.EndTicks, _logEntryCount, _
+                                      ApplicationState.ResultCount, ApplicationState.PageNumber, ApplicationState.TotalPages, _
+                                      ApplicationState.MaxRows, ApplicationState.TimeoutSeconds, ApplicationState.RetryCount, sNote)
+        RunningStatusTextBox.Text = "Done"
+        TabControl.SelectedTab = TabPage2
+        Call ToggleGUI(False)
+    End Sub
+
+    Private Sub ChangeRegExLibrary()
+        OpenFileDialog1.Filter = "RegEx Library|" & ApplicationState.RegExLibraryFileName
+        OpenFileDialog1.FileName = ApplicationState.RegExLibraryFileName
+        If OpenFileDialog1.ShowDialog(Me) = DialogResult.OK Then
+            Call SetRegExLibrary(OpenFileDialog1.FileName)
+        End If
+    End Sub
+
+    Private Sub SetRegExLibrary(ByVal sLibrary As String)
+        ApplicationState.CurrentUser = sLibrary
+        ApplicationState.SelectedFileName = IO.Path.GetDirectoryName(sLibrary.Replace("\", IO.Path.DirectorySeparatorChar))
+        ApplicationState.IsCancelRequested = IO.File.Exists(sLibrary)
+        CurrentLibraryTextBox.Text = sLibrary
+        Call PopulateRegExBoxes(True)
+    End Sub
+
+    ''' <summary>
+    ''' Fills the pattern box with the saved ad-hoc patterns then the library's, and, with
+    ''' pbLoadGroups, the group list with the library's groups.
+    ''' </summary>
+    Private Sub PopulateRegExBoxes(ByVal pbLoadGroups As Boolean)
+        Dim sText As String = RegExPatternsComboBox.Text
+        _libraryPatterns.Clear()
+        If pbLoadGroups Then RegExGroupsListBox.Items.Clear()
+        If ApplicationState.IsCancelRequested Then
+            Dim dtLibrary As DataTable = WorkbookReviewer.ExecuteAccessQuery("SELECT * FROM qryRegExPatternsWithGroup ORDER BY GroupName, RegExDescription")
+            If pbLoadGroups Then RegExGroupsListBox.Items.Add(ApplicationState.AllGroupsLabel)
+            For Each drPattern As DataRow In dtLibrary.Rows
+                If pbLoadGroups AndAlso Not RegExGroupsListBox.Items.Contains(drPattern.Item("GroupName").ToString) Then
+                    RegExGroupsListBox.Items.Add(drPattern.Item("GroupName").ToString)
+                End If
+                _libraryPatterns.Add(drPattern.Item("RegExPattern").ToString)
+            Next
+        End If
+        _adHocPatternTable = ExecuteWorkspaceQuery("SELECT RegExPattern FROM tblAdHocPatterns ORDER BY RegExPattern", Nothing)
+        _adHocPatterns.Clear()
+        For Each drPattern As DataRow In _adHocPatternTable.Rows
+            _adHocPatterns.Add(drPattern.Item("RegExPattern").ToString)
+        Next
+        RegExPatternsComboBox.Items.Clear()
+        RegExPatternsComboBox.Items.AddRange(_adHocPatterns.ToArray())
+        RegExPatternsComboBox.Items.AddRange(_libraryPatterns.ToArray())
+        RegExPatternsComboBox.Text = sText
+    End Sub
+
+    Private Sub SavePattern()
+        Dim sPattern As String = RegExPatternsComboBox.Text
+        If sPattern.Length = 0 OrElse _adHocPatterns.Contains(sPattern) Then Exit Sub
+        ExecuteWorkspaceQuery("INSERT INTO tblAdHocPatterns (RegExPattern) VALUES(?)", sPattern)
+        Call PopulateRegExBoxes(False)
+    End Sub
+
+    Private Sub DeletePattern()
+        Dim sPattern As String = RegExPatternsComboBox.Text
+        If Not _adHocPatterns.Contains(sPattern) Then Exit Sub
+        ExecuteWorkspaceQuery("DELETE FROM tblAdHocPatterns WHERE RegExPattern = ?", sPattern)
+        RegExPatternsComboBox.Text = ""
+        Call PopulateRegExBoxes(False)
+    End Sub
+
+    ''' <summary>
+    ''' Saves the chosen library pattern as an ad-hoc pattern and makes it the pattern source.
+    ''' </summary>
+    Private Sub CopyToAdHoc()
+        If Not _libraryPatterns.Contains(RegExPatternsComboBox.Text) Then Exit Sub
+        Call SavePattern()
+        AdHocPatternRadioButton.Checked = True
+    End Sub
+
+    ''' <summary>
+    ''' Runs one statement on Workspace.mde, with pValue for its "?" when given, and returns the rows it reads.
+    ''' </summary>
+    Private Function ExecuteWorkspaceQuery(ByVal sSQL As String, ByVal pValue As Object) As DataTable
+        Dim oDbConnection As OleDb.OleDbConnection = Nothing
+        Dim oDbCommand As OleDb.OleDbCommand = Nothing
+        Try
+            Dim sDbWorkspace As String = ApplicationState.ApplicationFolder & "\Workspace.mde"
+            If Not IO.File.Exists(sDbWorkspace) Then
+                Throw New Exception("Missing AdHoc Pattern database: '" & sDbWorkspace & "'!")
+            End If
+            oDbConnection = New OleDb.OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & sDbWorkspace & ";")
+            oDbConnection.Open()
+            oDbCommand = New OleDb.OleDbCommand
+            oDbCommand.CommandType = CommandType.Text
+            oDbCommand.Connection = oDbConnection
+            oDbCommand.CommandText = sSQL
+            If pValue IsNot Nothing Then oDbCommand.Parameters.AddWithValue("RegExPattern", pValue)
+            Return WorkbookReviewer.ReadDataReaderToTable(oDbCommand.ExecuteReader())
+        Finally
+            If oDbCommand IsNot Nothing Then oDbCommand.Dispose()
+            If oDbConnection IsNot Nothing Then
+                If oDbConnection.State <> ConnectionState.Closed Then oDbConnection.Close()
+                oDbConnection.Dispose()
+            End If
+        End Try
+    End Function
+
+#End Region
+
 End Class
