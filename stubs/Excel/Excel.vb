@@ -118,7 +118,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
         ''' <summary>The paths of the external workbook links as a 1-based array, or Nothing.</summary>
         Public Function LinkSources(Optional ByVal Type As Object = Nothing) As Object
             Dim oPaths As List(Of String) = RelatedParts("/xl/workbook.xml", "externalLink").
-                SelectMany(Function(sPart) Related(sPart, "externalLinkPath")).ToList()
+                SelectMany(Function(sPart) Related(sPart, "externalLinkPath")).Select(Function(s) If(s.StartsWith("file:///"), s.Substring(8), s)).ToList()
             If oPaths.Count = 0 Then Return Nothing
             Dim aLinks As Array = Array.CreateInstance(GetType(Object), {oPaths.Count}, {1})
             For i As Integer = 0 To oPaths.Count - 1
