@@ -91,8 +91,11 @@ Friend Module TestHelpers
         Return sPath
     End Function
 
-    ''' <summary>Runs the action while a timer answers every dialog it opens; returns each dialog's title and text.</summary>
-    Friend Function AnswerDialogs(ByVal action As Action, Optional ByVal answer As DialogResult = DialogResult.OK) As List(Of String)
+    ''' <summary>
+    ''' Runs the action while a timer answers every dialog it opens; returns each dialog's title and text.
+    ''' A file dialog gets sFileName typed into its file name box and its Open button pressed.
+    ''' </summary>
+    Friend Function AnswerDialogs(ByVal action As Action, Optional ByVal answer As DialogResult = DialogResult.OK, Optional ByVal sFileName As String = Nothing) As List(Of String)
         Dim oSeen As New List(Of String)
         Dim oBefore As Form() = Application.OpenForms.Cast(Of Form).ToArray()
         Using oTimer As New Timer With {.Interval = 100}
@@ -100,13 +103,29 @@ Friend Module TestHelpers
                                         For Each oForm As Form In Application.OpenForms.Cast(Of Form).Except(oBefore).ToArray()
                                             Dim oText As Reflection.FieldInfo = oForm.GetType().GetField("msgbox_text", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
                                             oSeen.Add(oForm.Text & ": " & If(oText?.GetValue(oForm), ""))
-                                            oForm.DialogResult = answer
+                                            Dim oControls As List(Of Control) = AllControls(oForm).ToList()
+                                            Dim oOpen As Button = oControls.OfType(Of Button).FirstOrDefault(Function(b) b.Text = "Open")
+                                            If sFileName IsNot Nothing AndAlso oOpen IsNot Nothing Then
+                                                oControls.OfType(Of ComboBox).Last(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = sFileName
+                                                oOpen.PerformClick()
+                                            Else
+                                                oForm.DialogResult = answer
+                                            End If
                                         Next
                                     End Sub
             oTimer.Start()
             action()
         End Using
         Return oSeen
+    End Function
+
+    Private Iterator Function AllControls(ByVal oParent As Control) As IEnumerable(Of Control)
+        For Each oControl As Control In oParent.Controls
+            Yield oControl
+            For Each oChild As Control In AllControls(oControl)
+                Yield oChild
+            Next
+        Next
     End Function
 
     Friend Function QueryColumn(ByVal sDatabase As String, ByVal sSql As String) As List(Of Object)
