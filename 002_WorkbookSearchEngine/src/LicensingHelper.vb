@@ -23,55 +23,29 @@ Public Class LicensingHelper
     ''' Returns the stored answer; an empty table reads as "" and is no error.
     ''' </summary>
     Public Function ReadLastWebResponse() As String
-        Dim sResponse As String = ""
-        ExecuteWorkspaceCommand("SELECT WebResponse FROM " & AppStartup.LastWebResponseTableName,
-                                Sub(oCommand)
-                                    Dim oReader As OleDb.OleDbDataReader = oCommand.ExecuteReader()
-                                    If oReader.Read() Then sResponse = oReader.Item("WebResponse").ToString
-                                    oReader.Close()
-                                End Sub)
-        Return sResponse
+        Dim dtResponse As DataTable = RunWorkspaceQuery("SELECT WebResponse FROM " & AppStartup.LastWebResponseTableName, Nothing)
+        If dtResponse Is Nothing OrElse dtResponse.Rows.Count = 0 Then Return ""
+        Return dtResponse.Rows(0).Item("WebResponse").ToString
     End Function
 
     ''' <summary>
     ''' Replaces the stored answer with this one.
     ''' </summary>
     Public Sub WriteLastWebResponse(ByVal sResponse As String)
-        ExecuteWorkspaceCommand("DELETE FROM " & AppStartup.LastWebResponseTableName, Sub(oCommand) oCommand.ExecuteNonQuery())
-        If Not SuccessFlag Then Exit Sub
-        ExecuteWorkspaceCommand("INSERT INTO " & AppStartup.LastWebResponseTableName & " (WebResponse) VALUES(?)",
-                                Sub(oCommand)
-                                    oCommand.Parameters.AddWithValue("WebResponse", sResponse)
-                                    oCommand.ExecuteNonQuery()
-                                End Sub)
+        If RunWorkspaceQuery("DELETE FROM " & AppStartup.LastWebResponseTableName, Nothing) IsNot Nothing Then
+            RunWorkspaceQuery("INSERT INTO " & AppStartup.LastWebResponseTableName & " (WebResponse) VALUES(?)", sResponse)
+        End If
     End Sub
 
-    Private Sub ExecuteWorkspaceCommand(ByVal sSQL As String, ByVal runCommand As Action(Of OleDb.OleDbCommand))
-        Dim sWorkspace As String = ApplicationState.ApplicationFolder & "\" & ApplicationState.ControlDatabaseFileName
-        Dim oConnection As OleDb.OleDbConnection = Nothing
-        Dim oCommand As OleDb.OleDbCommand = Nothing
+    Private Function RunWorkspaceQuery(ByVal sSQL As String, ByVal pValue As Object) As DataTable
         SuccessFlag = True
         LastErrorMessage = ""
         Try
-            If Not IO.File.Exists(sWorkspace) Then
-                Throw New Exception("Required Component Missing: '" & sWorkspace & "'!")
-            End If
-            oConnection = New OleDb.OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & sWorkspace & ";")
-            oConnection.Open()
-            oCommand = New OleDb.OleDbCommand
-            oCommand.CommandType = CommandType.Text
-            oCommand.Connection = oConnection
-            oCommand.CommandText = sSQL
-            runCommand(oCommand)
+            Return WorkbookReviewer.ExecuteWorkspaceQuery(sSQL, pValue)
         Catch ex As Exception
             SuccessFlag = False
             LastErrorMessage = ex.Message
-        Finally
-            If oCommand IsNot Nothing Then oCommand.Dispose()
-            If oConnection IsNot Nothing Then
-                If oConnection.State <> ConnectionState.Closed Then oConnection.Close()
-                oConnection.Dispose()
-            End If
+            Return Nothing
         End Try
-    End Sub
+    End Function
 End Class

@@ -26,9 +26,8 @@ Public Class UsageLogging
         _WebsiteResponded = False
         _WebSiteResponse = ""
         Try
-            Dim sReport As String = String.Format("CustomerID={0}&ProductID={1}&CopyID={2}&MiscInfo={3}&Machine={4}",
-                                                  Uri.EscapeDataString(CustomerID), Uri.EscapeDataString(ProductID), Uri.EscapeDataString(CopyID),
-                                                  Uri.EscapeDataString(MiscInfo), Uri.EscapeDataString(Environment.MachineName))
+            Dim sReport As String = String.Format("CustomerID={0}&ProductID={1}&CopyID={2}&MiscInfo={3}", Uri.EscapeDataString(CustomerID),
+                                                  Uri.EscapeDataString(ProductID), Uri.EscapeDataString(CopyID), Uri.EscapeDataString(MiscInfo))
             Dim oRequest As Net.HttpWebRequest = CType(Net.WebRequest.Create(My.Settings.cfgUsageWebsiteUrl), Net.HttpWebRequest)
             oRequest.Method = "POST"
             oRequest.ContentType = "application/x-www-form-urlencoded"

@@ -337,6 +337,34 @@ CloseWorkbook:
 
 #End Region
 
+    ''' <summary>
+    ''' Runs one statement on Workspace.mde, with pValue for its "?" when given, and returns the rows it reads.
+    ''' </summary>
+    Public Function ExecuteWorkspaceQuery(ByVal sSQL As String, ByVal pValue As Object) As DataTable
+        Dim oDbConnection As OleDb.OleDbConnection = Nothing
+        Dim oDbCommand As OleDb.OleDbCommand = Nothing
+        Try
+            Dim sDbWorkspace As String = ApplicationState.ApplicationFolder & "\" & ApplicationState.WorkspaceFileName
+            If Not IO.File.Exists(sDbWorkspace) Then
+                Throw New Exception("Missing workspace database: '" & sDbWorkspace & "'!")
+            End If
+            oDbConnection = New OleDb.OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & sDbWorkspace & ";")
+            oDbConnection.Open()
+            oDbCommand = New OleDb.OleDbCommand
+            oDbCommand.CommandType = CommandType.Text
+            oDbCommand.Connection = oDbConnection
+            oDbCommand.CommandText = sSQL
+            If pValue IsNot Nothing Then oDbCommand.Parameters.AddWithValue("Value", pValue)
+            Return ReadDataReaderToTable(oDbCommand.ExecuteReader())
+        Finally
+            If oDbCommand IsNot Nothing Then oDbCommand.Dispose()
+            If oDbConnection IsNot Nothing Then
+                If oDbConnection.State <> ConnectionState.Closed Then oDbConnection.Close()
+                oDbConnection.Dispose()
+            End If
+        End Try
+    End Function
+
 #Region "Log Review Type"
 
     ''' <summary>

@@ -643,7 +643,6 @@ cleanup:
         _excelApplication.Quit()
         WorkbookReviewer.ReleaseComObject(_excelApplication)
         _excelApplication = Nothing
-        ApplicationState.AutomationController.KillSavedProcessIDs()
 
         ApplicationState.EndTicks = CLng((Now - _startTime).TotalSeconds)
         Dim sNote As String = ""
@@ -703,7 +702,7 @@ cleanup:
                 _libraryPatterns.Add(drPattern.Item("RegExPattern").ToString)
             Next
         End If
-        _adHocPatternTable = ExecuteWorkspaceQuery("SELECT RegExPattern FROM tblAdHocPatterns ORDER BY RegExPattern", Nothing)
+        _adHocPatternTable = WorkbookReviewer.ExecuteWorkspaceQuery("SELECT RegExPattern FROM tblAdHocPatterns ORDER BY RegExPattern", Nothing)
         _adHocPatterns.Clear()
         For Each drPattern As DataRow In _adHocPatternTable.Rows
             _adHocPatterns.Add(drPattern.Item("RegExPattern").ToString)
@@ -717,14 +716,14 @@ cleanup:
     Private Sub SavePattern()
         Dim sPattern As String = RegExPatternsComboBox.Text
         If sPattern.Length = 0 OrElse _adHocPatterns.Contains(sPattern) Then Exit Sub
-        ExecuteWorkspaceQuery("INSERT INTO tblAdHocPatterns (RegExPattern) VALUES(?)", sPattern)
+        WorkbookReviewer.ExecuteWorkspaceQuery("INSERT INTO tblAdHocPatterns (RegExPattern) VALUES(?)", sPattern)
         Call PopulateRegExBoxes(False)
     End Sub
 
     Private Sub DeletePattern()
         Dim sPattern As String = RegExPatternsComboBox.Text
         If Not _adHocPatterns.Contains(sPattern) Then Exit Sub
-        ExecuteWorkspaceQuery("DELETE FROM tblAdHocPatterns WHERE RegExPattern = ?", sPattern)
+        WorkbookReviewer.ExecuteWorkspaceQuery("DELETE FROM tblAdHocPatterns WHERE RegExPattern = ?", sPattern)
         RegExPatternsComboBox.Text = ""
         Call PopulateRegExBoxes(False)
     End Sub
@@ -737,34 +736,6 @@ cleanup:
         Call SavePattern()
         AdHocPatternRadioButton.Checked = True
     End Sub
-
-    ''' <summary>
-    ''' Runs one statement on Workspace.mde, with pValue for its "?" when given, and returns the rows it reads.
-    ''' </summary>
-    Private Function ExecuteWorkspaceQuery(ByVal sSQL As String, ByVal pValue As Object) As DataTable
-        Dim oDbConnection As OleDb.OleDbConnection = Nothing
-        Dim oDbCommand As OleDb.OleDbCommand = Nothing
-        Try
-            Dim sDbWorkspace As String = ApplicationState.ApplicationFolder & "\Workspace.mde"
-            If Not IO.File.Exists(sDbWorkspace) Then
-                Throw New Exception("Missing AdHoc Pattern database: '" & sDbWorkspace & "'!")
-            End If
-            oDbConnection = New OleDb.OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & sDbWorkspace & ";")
-            oDbConnection.Open()
-            oDbCommand = New OleDb.OleDbCommand
-            oDbCommand.CommandType = CommandType.Text
-            oDbCommand.Connection = oDbConnection
-            oDbCommand.CommandText = sSQL
-            If pValue IsNot Nothing Then oDbCommand.Parameters.AddWithValue("RegExPattern", pValue)
-            Return WorkbookReviewer.ReadDataReaderToTable(oDbCommand.ExecuteReader())
-        Finally
-            If oDbCommand IsNot Nothing Then oDbCommand.Dispose()
-            If oDbConnection IsNot Nothing Then
-                If oDbConnection.State <> ConnectionState.Closed Then oDbConnection.Close()
-                oDbConnection.Dispose()
-            End If
-        End Try
-    End Function
 
 #End Region
 

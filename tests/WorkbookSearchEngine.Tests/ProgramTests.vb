@@ -45,7 +45,7 @@ Public Class StartupTests
             Dim oUsage As New UsageLogging With {.CustomerID = "C1", .ProductID = "P1", .CopyID = "7", .MiscInfo = "Acme / WSE"}
             oUsage.Log_Product_Usage()
             Assert.True(oUsage.Success AndAlso oUsage.WebsiteResponded AndAlso oUsage.LicenseDisabled)
-            Assert.StartsWith("CustomerID=C1&ProductID=P1&CopyID=7&MiscInfo=Acme%20%2F%20WSE&Machine=", File.ReadAllText(sRecord))
+            Assert.Equal("CustomerID=C1&ProductID=P1&CopyID=7&MiscInfo=Acme%20%2F%20WSE" & Environment.NewLine, File.ReadAllText(sRecord))
             oSite.Kill()
             oSite.WaitForExit()
             oUsage.Log_Product_Usage()
