@@ -474,10 +474,9 @@ cleanup:
     End Sub
 
     ''' <summary>
-    ''' The typed text is the ad-hoc pattern; the label tells where a listed pattern comes from.
+    ''' The label tells where the chosen pattern comes from.
     ''' </summary>
     Private Sub RegExPatternsComboBox_TextChanged(sender As Object, e As EventArgs)
-        ApplicationState.SearchText = RegExPatternsComboBox.Text
         If _adHocPatterns.Contains(RegExPatternsComboBox.Text) Then
             PatternSourceLabel.Text = "Pattern (saved ad-hoc):"
         ElseIf _libraryPatterns.Contains(RegExPatternsComboBox.Text) Then

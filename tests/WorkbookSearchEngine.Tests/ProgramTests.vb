@@ -132,11 +132,15 @@ Public Class FormTests
     End Sub
 
     <Fact>
-    Public Sub StartWarnsWhenTheLibraryOrTheTargetIsMissing()
+    Public Sub StartWarnsOfAMissingTargetAnInvalidPatternAndAMissingLibrary()
         Dim oForm As frmMain = OpenForm()
         oForm.RegExGroupsListBox.SelectedItem = "<All Groups>"
         Assert.Equal({"Operation Warning: Choose a Root Folder or File to search!"}, AnswerDialogs(Sub() oForm.StartProcessingButton.PerformClick()))
         Assert.True(oForm.StartProcessingButton.Enabled)
+        oForm.AdHocPatternRadioButton.Checked = True
+        oForm.RegExPatternsComboBox.Text = "(unclosed"
+        Assert.Equal({"Operation Warning: Invalid RegEx pattern(s):" & vbNewLine & "Ad-Hoc Pattern/(unclosed" & vbCrLf},
+                     AnswerDialogs(Sub() oForm.StartProcessingButton.PerformClick()))
         oForm.Close()
         File.Delete(Path.Combine(_folder, "RegExLibrary.mde"))
         oForm = OpenForm()
