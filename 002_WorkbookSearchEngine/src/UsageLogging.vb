@@ -10,7 +10,6 @@ Public Class UsageLogging
     Public ReadOnly Property Success As Boolean
     Public ReadOnly Property WebsiteResponded As Boolean
     Public ReadOnly Property WebSiteResponse As String = ""
-    Public ReadOnly Property LastErrorText As String = ""
 
     ''' <summary>
     ''' True when the website answered that this copy's licence is disabled.
@@ -44,7 +43,6 @@ Public Class UsageLogging
             ' offline: the website can't be reached
         Catch ex As Exception
             _Success = False
-            _LastErrorText = ex.Message
         End Try
     End Sub
 End Class

@@ -2,7 +2,6 @@
 ' force: SecureLicenseManager.Validate always refuses with NoLicenseException, as on a machine without
 ' a licence. It makes and accepts no key.
 Public Class SecureLicenseManager
-
     Public Shared Function Validate(ByVal instance As Object, ByVal type As Type, ByVal info As LicenseValidationRequestInfo) As SecureLicense
         Throw New NoLicenseException("No valid license was found for this software.")
     End Function

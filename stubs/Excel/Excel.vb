@@ -11,7 +11,6 @@ Imports OfficeOpenXml
 Namespace Global.Microsoft.Office.Core
     Public Enum MsoAutomationSecurity
         msoAutomationSecurityLow = 1
-        msoAutomationSecurityByUI = 2
         msoAutomationSecurityForceDisable = 3
     End Enum
 End Namespace
@@ -27,7 +26,6 @@ Namespace Global.Microsoft.Office.Interop.Excel
     End Enum
 
     Public Enum XlSearchDirection
-        xlNext = 1
         xlPrevious = 2
     End Enum
 
@@ -138,8 +136,12 @@ Namespace Global.Microsoft.Office.Interop.Excel
             If Not _parts.ContainsKey(sRels) Then Return New String() {}
             Return From oRel In _parts(sRels).Root.Elements()
                    Where oRel.Attribute("Type").Value.EndsWith("/" & sType)
-                   Select If(oRel.Attribute("TargetMode")?.Value = "External", oRel.Attribute("Target").Value,
-                             New Uri(New Uri("http://p" & sPart), oRel.Attribute("Target").Value).AbsolutePath)
+                   Select If(oRel.Attribute("TargetMode")?.Value = "External", oRel.Attribute("Target").Value, PartName(sPart, oRel.Attribute("Target").Value))
+        End Function
+
+        ''' <summary>The part that a relationship target names, relative to the part that holds it.</summary>
+        Private Shared Function PartName(ByVal sPart As String, ByVal sTarget As String) As String
+            Return New Uri(New Uri("http://p" & sPart), sTarget).AbsolutePath
         End Function
 
         Friend Function RelatedParts(ByVal sPart As String, ByVal sType As String) As IEnumerable(Of String)
@@ -155,7 +157,7 @@ Namespace Global.Microsoft.Office.Interop.Excel
             Dim sId As String = Part("/xl/workbook.xml").Descendants().First(Function(e) e.Name.LocalName = "sheet" AndAlso e.Attribute("name").Value = sSheetName).Attribute(xR + "id").Value
             Return Part("/xl/_rels/workbook.xml.rels").Root.Elements().
                 Where(Function(e) e.Attribute("Id").Value = sId).
-                Select(Function(e) New Uri(New Uri("http://p/xl/workbook.xml"), e.Attribute("Target").Value).AbsolutePath).First()
+                Select(Function(e) PartName("/xl/workbook.xml", e.Attribute("Target").Value)).First()
         End Function
 
         ''' <summary>The connection string and command text of a connection in xl/connections.xml.</summary>
