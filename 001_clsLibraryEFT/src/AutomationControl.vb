@@ -276,12 +276,12 @@ Public Class AutomationControl
     End Function
 
     ''' <summary>
-    ''' Ends one process by ID. It never reports failure: exceptions are swallowed, and ClearError
-    ''' leaves Success True. A PID that is no longer running throws in GetProcessById and is
-    ''' silently skipped. A non-numeric ID fails in CInt and is skipped the same way.
+    ''' Ends one process by ID. A failure sets Success False and LastErrorText: a PID that is no
+    ''' longer running throws in GetProcessById, a non-numeric ID fails in CInt, and Kill can be
+    ''' refused.
     ''' </summary>
     Public Sub KillProcessID(ByVal sProcessID As String, Optional ByVal sProcessName As String = "")
-        Dim oProcess As Process
+        Dim oProcess As Process = Nothing
 
         Try
             ClearError()
@@ -297,17 +297,21 @@ Public Class AutomationControl
                         ' WaitForExit has no timeout and blocks until the process has actually
                         ' exited.
                         oProcess.WaitForExit()
-                        oProcess.Close()
                     End If
                 Else
                     oProcess.Kill()
                     oProcess.WaitForExit()
-                    oProcess.Close()
                 End If
 
             End If
 
         Catch ex As Exception
+            LastErrorMessage = ex.Message
+            SuccessFlag = False
+        Finally
+            If Not oProcess Is Nothing Then
+                oProcess.Close()
+            End If
 
         End Try
     End Sub

@@ -115,12 +115,12 @@ Public Class ErrorLog
             sb.Append(Environment.NewLine & "-------------------------------------------------------")
 
             ' Open the log file for writing
-            Dim fsAppLog As IO.FileStream = IO.File.Open(ErrorLogFilePath, IO.FileMode.Append, IO.FileAccess.Write)
-            ' Write data to the log file
-            Dim swAppLog As New IO.StreamWriter(fsAppLog)
-            swAppLog.Write(sb.ToString) ' to log
-            swAppLog.Close() ' Close the file/stream
-            fsAppLog.Close() ' Close the file/stream
+            Using fsAppLog As IO.FileStream = IO.File.Open(ErrorLogFilePath, IO.FileMode.Append, IO.FileAccess.Write)
+                ' Write data to the log file
+                Using swAppLog As New IO.StreamWriter(fsAppLog)
+                    swAppLog.Write(sb.ToString) ' to log
+                End Using ' Close the file/stream
+            End Using ' Close the file/stream
         Catch ex As Exception
             Throw ex
         End Try
@@ -147,12 +147,12 @@ Public Class ErrorLog
             sb.Append(Environment.NewLine & "-------------------------------------------------------")
 
             ' Open the log file for writing
-            Dim fsAppLog As IO.FileStream = IO.File.Open(ErrorLogFilePath, IO.FileMode.Append, IO.FileAccess.Write)
-            ' Write data to the log file
-            Dim swAppLog As New IO.StreamWriter(fsAppLog)
-            swAppLog.Write(sb.ToString)
-            swAppLog.Close() ' Close the file.
-            fsAppLog.Close()
+            Using fsAppLog As IO.FileStream = IO.File.Open(ErrorLogFilePath, IO.FileMode.Append, IO.FileAccess.Write)
+                ' Write data to the log file
+                Using swAppLog As New IO.StreamWriter(fsAppLog)
+                    swAppLog.Write(sb.ToString)
+                End Using ' Close the file.
+            End Using
         Catch ex As Exception
             Throw ex
         End Try
@@ -177,17 +177,17 @@ Public Class ErrorLog
 
             sb.Append(Environment.NewLine & "******************** Exception Info *******************")
             sb.Append(Environment.NewLine & exception.Message.ToString)
-            sb.Append(Environment.NewLine & exception.Source.ToString)
-            sb.Append(Environment.NewLine & exception.StackTrace.ToString)
+            sb.Append(Environment.NewLine & exception.Source)
+            sb.Append(Environment.NewLine & exception.StackTrace)
             sb.Append(Environment.NewLine & "*******************************************************")
 
             ' Open the log file for writing
-            Dim fsAppLog As IO.FileStream = IO.File.Open(ErrorLogFilePath, IO.FileMode.Append, IO.FileAccess.Write)
-            ' Write data to the log file
-            Dim swAppLog As New IO.StreamWriter(fsAppLog)
-            swAppLog.Write(sb.ToString)
-            swAppLog.Close() ' Close the file.
-            fsAppLog.Close()
+            Using fsAppLog As IO.FileStream = IO.File.Open(ErrorLogFilePath, IO.FileMode.Append, IO.FileAccess.Write)
+                ' Write data to the log file
+                Using swAppLog As New IO.StreamWriter(fsAppLog)
+                    swAppLog.Write(sb.ToString)
+                End Using ' Close the file.
+            End Using
 
             If DisplayMessage Then
                 Dim strMsg As String = "Check Log for details." & Environment.NewLine & sb.ToString

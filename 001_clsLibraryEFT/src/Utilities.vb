@@ -273,8 +273,6 @@ Public Class Utilities
                 Return False
             End If
 
-            ' The archive is only closed here, on the success path.
-            oZip.CloseZip()
             ClearErrorStatus()
             Return True
 
@@ -282,6 +280,9 @@ Public Class Utilities
             Me._errorText = ex.Message
             Me._succeeded = False
             Return False
+        Finally
+            ' The archive is closed on every path, failed ones included.
+            If oZip IsNot Nothing Then oZip.CloseZip()
         End Try
 
 

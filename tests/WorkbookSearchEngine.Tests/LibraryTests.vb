@@ -13,11 +13,13 @@ Public Class LogTests
         Catch ex As Exception
             oLog.LogException(ex, New NameValueCollection From {{"k", "extra info"}})
         End Try
+        oLog.LogException(New Exception("never thrown"))
         Dim sText As String = File.ReadAllText(sFile)
         Assert.Contains("--------------------- Log Entry -----------------------" & Environment.NewLine & "plain entry", sText)
         Assert.Contains("first value" & Environment.NewLine & "second value", sText)
         Assert.DoesNotContain("a" & Environment.NewLine, sText)
         Assert.True(sText.IndexOf("extra info") < sText.IndexOf("boom"))
+        Assert.Contains("never thrown", sText)
         oLog.Delete()
         Assert.False(File.Exists(sFile))
         oLog.Delete()
@@ -34,8 +36,10 @@ Public Class LogTests
         Catch ex As Exception
             oLog.LogException(ex)
         End Try
+        oLog.LogException(New Exception("never thrown"))
         Dim sText As String = File.ReadAllText(sFile)
         Assert.Matches(" - stamped", sText)
+        Assert.Contains("never thrown", sText)
         Assert.Contains("bad" & Environment.NewLine & "test", sText)
         oLog.Delete()
         Assert.False(File.Exists(sFile))
@@ -141,7 +145,7 @@ Public Class AutomationControlTests
         oControl.KillProcessID(oSleeper.Id.ToString, "sleep")
         Assert.True(oSleeper.HasExited)
         oControl.KillProcessID("not a number")
-        Assert.True(oControl.Success)
+        Assert.False(oControl.Success)
     End Sub
 
     <Fact>
