@@ -169,7 +169,7 @@ Friend Module WorkbookReviewer
                             oCodeModule = oVBComponent.CodeModule
                             sVBComponentName = oVBComponent.Name
                             'CodeModules are collections containing the code lines
-                            For iFoundOnLine = 1 To oCodeModule.CountOfLines - 1
+                            For iFoundOnLine = 1 To oCodeModule.CountOfLines
                                 If ApplicationState.IsLicenseChecked Then
                                     GoTo CloseWorkbook
                                 End If
@@ -318,20 +318,20 @@ CloseWorkbook:
     Public Function ExecuteAccessQuery(ByVal SQLStatement As String) As DataTable
 
         Dim connString As String = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & ApplicationState.CurrentUser & ";"
-        Dim dbConnect As New OleDb.OleDbConnection(connString)
-        dbConnect.Open()
-        Dim dbCmd As New OleDb.OleDbCommand
-        dbCmd.CommandType = CommandType.Text
-        dbCmd.Connection = dbConnect
-        dbCmd.CommandText = SQLStatement
-        Dim dbDR As OleDb.OleDbDataReader = dbCmd.ExecuteReader
-        Dim dtResults As DataTable = ReadDataReaderToTable(CType(dbDR, IDataReader))
-        dbDR.Close()
-        dbCmd.Dispose()
-        dbConnect.Close()
-        dbConnect.Dispose()
+        Using dbConnect As New OleDb.OleDbConnection(connString)
+            dbConnect.Open()
+            Dim dbCmd As New OleDb.OleDbCommand
+            dbCmd.CommandType = CommandType.Text
+            dbCmd.Connection = dbConnect
+            dbCmd.CommandText = SQLStatement
+            Dim dbDR As OleDb.OleDbDataReader = dbCmd.ExecuteReader
+            Dim dtResults As DataTable = ReadDataReaderToTable(CType(dbDR, IDataReader))
+            dbDR.Close()
+            dbCmd.Dispose()
+            dbConnect.Close()
 
-        Return dtResults
+            Return dtResults
+        End Using
 
     End Function
 
@@ -684,7 +684,6 @@ nxt:
         Dim sWorkbookPath As String
         Dim sPattern As String
         Dim sProcedure As String
-        Dim sSQLFormatted As String
         Dim sDatabaseFileName As String
         Dim sConfidentialDatabase As String
         Dim sConnString As String
@@ -714,15 +713,11 @@ nxt:
             'Add each match found to the log
             For Each drMatches In ApplicationState.GroupsTable.Rows
                 ' GetTrimmedValueOrDefault turns DBNull, Nothing and whitespace-only values into
-                ' "" before they are trimmed and escaped.
+                ' "" before they are trimmed.
                 sPattern = Trim(CStr(GetTrimmedValueOrDefault(drMatches.Item("Pattern"), "")))
-                sPattern = EscapeSingleQuotes(sPattern)
                 sMatch = Trim(CStr(GetTrimmedValueOrDefault(drMatches.Item("Match"), "")))
-                sMatch = EscapeSingleQuotes(sMatch)
                 sModule = Trim(CStr(GetTrimmedValueOrDefault(drMatches.Item("Module"), "")))
-                sModule = EscapeSingleQuotes(sModule)
                 sProcedure = Trim(CStr(GetTrimmedValueOrDefault(drMatches.Item("Procedure"), "")))
-                sProcedure = EscapeSingleQuotes(sProcedure)
                 'collapse runs of whitespace; long matches also go to the MatchLong field
                 sMatch = Regex.Replace(sMatch, "\s{1,}", " ")
                 If sMatch.Length > 255 Then
@@ -737,8 +732,8 @@ nxt:
                 ' that names an existing file; otherwise both are "N/A".
                 If sWorkbookPath.Length > 0 Then
                     If File.Exists(sWorkbookPath) Then
-                        sWorkbookName = EscapeSingleQuotes(Path.GetDirectoryName(sWorkbookPath))
-                        sWorkbook = EscapeSingleQuotes(Path.GetFileName(sWorkbookPath))
+                        sWorkbookName = Path.GetDirectoryName(sWorkbookPath)
+                        sWorkbook = Path.GetFileName(sWorkbookPath)
                     Else
                         sWorkbookName = "N/A"
                         sWorkbook = "N/A"
@@ -747,16 +742,18 @@ nxt:
                     sWorkbookName = "N/A"
                     sWorkbook = "N/A"
                 End If
-                sReviewType = EscapeSingleQuotes(drMatches.Item("ReviewType").ToString)
+                sReviewType = drMatches.Item("ReviewType").ToString
                 sSQL = ""
                 sSQL &= " INSERT INTO tblRegExMatchLog"
                 sSQL &= " ([Path], [Workbook], [Module], [Procedure], [Pattern], [Match], [MatchLong], [ReviewType])"
-                sSQL &= " VALUES('{0}','{1}','{2}','{3}','{4}','{5}','{6}','{7}')"
-                sSQLFormatted = String.Format(sSQL, sWorkbookName, sWorkbook, sModule, sProcedure, sPattern, sMatch, sMatchLong, sReviewType)
-                ' Double quotes are removed from the whole statement, so any " in a logged value
-                ' is not stored.
-                sSQLFormatted = sSQLFormatted.Replace("""", "")
-                dbCmd.CommandText = sSQLFormatted
+                sSQL &= " VALUES(?,?,?,?,?,?,?,?)"
+                dbCmd.CommandText = sSQL
+                dbCmd.Parameters.Clear()
+                ' Double quotes are removed from every logged value, so any " in a value is not
+                ' stored.
+                For Each sValue As String In {sWorkbookName, sWorkbook, sModule, sProcedure, sPattern, sMatch, sMatchLong, sReviewType}
+                    dbCmd.Parameters.AddWithValue("?", sValue.Replace("""", ""))
+                Next
                 lResults = dbCmd.ExecuteNonQuery
             Next
 
@@ -952,7 +949,7 @@ nxt:
 #End Region
 
 #Region "Utility functions"
-    'converts a column index to its column letter(s), up to two letters
+    'converts a column index to its column letters
     Public Function ToColumnLabel(ByVal lColIndex As Integer) As String
         'take column index and return column letter.
         Dim lQuotient As Integer
@@ -972,13 +969,13 @@ nxt:
             ' Fix(52 / 26) - 1 = 1, giving "A" & "Z".
             If lRemainder = 0 Then
                 lQuotient = CInt(Fix(lColIndex / 26) - 1)
-                sFirstLetter = Mid("ABCDEFGHIJKLMNOPQRSTUVWXYZ", lQuotient, 1)
+                sFirstLetter = ToColumnLabel(lQuotient)
                 sSecondLetter = "Z"
             Else
                 ' Otherwise the quotient picks the first letter and the remainder the second: 28
                 ' -> quotient 1, remainder 2 -> "AB".
                 lQuotient = CInt(Fix(lColIndex / 26))
-                sFirstLetter = Mid("ABCDEFGHIJKLMNOPQRSTUVWXYZ", lQuotient, 1)
+                sFirstLetter = ToColumnLabel(lQuotient)
                 sSecondLetter = Mid("ABCDEFGHIJKLMNOPQRSTUVWXYZ", lRemainder, 1)
             End If
         End If
@@ -1214,7 +1211,7 @@ nxt:
                         'may have a connection string (as well as SQL...)
                         sProvider = oPivotTable.SourceData.ToString
                         'These regex searches account for formatting tabs and line breaks
-                        sQuerySQL = Regex.Replace(sProvider, "[\x0A\x0D]", "")
+                        sQuerySQL = Regex.Replace(sProvider, "[\x0A\x0D]", " ")
                         sQuerySQL = Regex.Replace(sQuerySQL, "[\x09]", " ")
                         cCommands.Add(sQuerySQL)
                         If ApplicationState.IsSearchCancelled Then
@@ -1495,7 +1492,7 @@ nxt:
             ApplicationState.MaxRows += 1
             lerr = "Link Access Failed"
             ApplicationState.PageSize += 1
-            ApplicationState.GroupsTable.Rows.Add(ApplicationState.PageSize, pWorkbook.FullName, oWorksheet.Name, "<Failed!>", "<Failed!>", oError.Message, lerr)
+            ApplicationState.GroupsTable.Rows.Add(ApplicationState.PageSize, pWorkbook.FullName, "N/A", "<Failed!>", "<Failed!>", oError.Message, lerr)
             Return
         Finally
             ReleaseComObject(oWorksheet)

@@ -36,6 +36,10 @@ Public Class OleDbParameterCollection
     Public Sub AddWithValue(ByVal parameterName As String, ByVal value As Object)
         Values.Add(value)
     End Sub
+
+    Public Sub Clear()
+        Values.Clear()
+    End Sub
 End Class
 
 Public Class OleDbCommand

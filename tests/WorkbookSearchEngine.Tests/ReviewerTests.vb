@@ -197,7 +197,7 @@ Public Class LibraryDatabaseTests
         File.WriteAllText(sWorkbook, "")
         ResetState()
         ApplicationState.SelectedFileName = _folder
-        Dim sLong As String = New String("x"c, 300)
+        Dim sLong As String = New String("x"c, 254) & "'" & New String("x"c, 45)
         ApplicationState.GroupsTable.Rows.Add(1, sWorkbook, "Sheet's", "$A$1", "it's", "a   ""quoted""" & vbLf & " value", "Cell Value Match")
         ApplicationState.GroupsTable.Rows.Add(2, "/no/such.xlsx", "  ", Nothing, "p", sLong, "Cell Value Match")
         WorkbookReviewer.SaveRegExMatchLog()
