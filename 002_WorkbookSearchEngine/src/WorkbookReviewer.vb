@@ -13,12 +13,6 @@ Friend Module WorkbookReviewer
     ''' </summary>
     Friend Const CommentLinePattern As String = "^\s{0,}(?:'|REM\s)" 'commented code; begin with apostrophe, or REM
 
-    Public Function EscapeSingleQuotes(ByVal Input As String) As String
-        ' Each apostrophe is doubled so the value can sit inside a single-quoted SQL literal, e.g.
-        ' it's -> it''s.
-        Return Regex.Replace(Input, "\'", "''")
-    End Function
-
 #Region "Process Workbook"
 
     ''' <summary>
@@ -313,17 +307,19 @@ CloseWorkbook:
     ''' <summary>
     ''' Jet 4.0 is a 32-bit OLE DB provider, so the process must run as x86. The reader is fully
     ''' copied into a disconnected DataTable before the connection closes.
-    ''' ApplicationState.CurrentUser supplies the database file path.
+    ''' sDatabase, or else ApplicationState.CurrentUser, supplies the database file path, and pValue
+    ''' the value of the statement's "?" when given.
     ''' </summary>
-    Public Function ExecuteAccessQuery(ByVal SQLStatement As String) As DataTable
+    Public Function ExecuteAccessQuery(ByVal SQLStatement As String, Optional ByVal sDatabase As String = Nothing, Optional ByVal pValue As Object = Nothing) As DataTable
 
-        Dim connString As String = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & ApplicationState.CurrentUser & ";"
+        Dim connString As String = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & If(sDatabase, ApplicationState.CurrentUser) & ";"
         Using dbConnect As New OleDb.OleDbConnection(connString)
             dbConnect.Open()
             Dim dbCmd As New OleDb.OleDbCommand
             dbCmd.CommandType = CommandType.Text
             dbCmd.Connection = dbConnect
             dbCmd.CommandText = SQLStatement
+            If pValue IsNot Nothing Then dbCmd.Parameters.AddWithValue("Value", pValue)
             Dim dbDR As OleDb.OleDbDataReader = dbCmd.ExecuteReader
             Dim dtResults As DataTable = ReadDataReaderToTable(CType(dbDR, IDataReader))
             dbDR.Close()
@@ -341,28 +337,11 @@ CloseWorkbook:
     ''' Runs one statement on Workspace.mde, with pValue for its "?" when given, and returns the rows it reads.
     ''' </summary>
     Public Function ExecuteWorkspaceQuery(ByVal sSQL As String, ByVal pValue As Object) As DataTable
-        Dim oDbConnection As OleDb.OleDbConnection = Nothing
-        Dim oDbCommand As OleDb.OleDbCommand = Nothing
-        Try
-            Dim sDbWorkspace As String = ApplicationState.ApplicationFolder & "\" & ApplicationState.WorkspaceFileName
-            If Not IO.File.Exists(sDbWorkspace) Then
-                Throw New Exception("Missing workspace database: '" & sDbWorkspace & "'!")
-            End If
-            oDbConnection = New OleDb.OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & sDbWorkspace & ";")
-            oDbConnection.Open()
-            oDbCommand = New OleDb.OleDbCommand
-            oDbCommand.CommandType = CommandType.Text
-            oDbCommand.Connection = oDbConnection
-            oDbCommand.CommandText = sSQL
-            If pValue IsNot Nothing Then oDbCommand.Parameters.AddWithValue("Value", pValue)
-            Return ReadDataReaderToTable(oDbCommand.ExecuteReader())
-        Finally
-            If oDbCommand IsNot Nothing Then oDbCommand.Dispose()
-            If oDbConnection IsNot Nothing Then
-                If oDbConnection.State <> ConnectionState.Closed Then oDbConnection.Close()
-                oDbConnection.Dispose()
-            End If
-        End Try
+        Dim sDbWorkspace As String = ApplicationState.ApplicationFolder & "\" & ApplicationState.WorkspaceFileName
+        If Not IO.File.Exists(sDbWorkspace) Then
+            Throw New Exception("Missing workspace database: '" & sDbWorkspace & "'!")
+        End If
+        Return ExecuteAccessQuery(sSQL, sDbWorkspace, pValue)
     End Function
 
 #Region "Log Review Type"
