@@ -80,8 +80,8 @@ Module AppStartup
       ApplicationState.LicenseChecker.Validate()
       sMachineName = System.Environment.MachineName.ToUpper
       ' These flags take the Office 2003 and Office 2007 detection results as they stand.
-      ApplicationState.IsLicensedMachine = WorkbookReviewer.IsOffice2003Installed()
-      ApplicationState.IsWebResponseDisabled = WorkbookReviewer.IsOffice2007Installed()
+      ApplicationState.IsOffice2003Present = WorkbookReviewer.IsOffice2003Installed()
+      ApplicationState.IsOffice2007Present = WorkbookReviewer.IsOffice2007Installed()
 
       sAppPathRoot = System.IO.Path.GetPathRoot(path:=ApplicationState.ApplicationFolder)
       ' This check runs before any licence data is read or usage is reported. The message is

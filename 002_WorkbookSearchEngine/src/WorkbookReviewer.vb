@@ -17,7 +17,7 @@ Friend Module WorkbookReviewer
 
     ''' <summary>
     ''' Opens one workbook read-only without updating links, runs each enabled review and appends
-    ''' its findings to GroupsTable. Open and review failures are logged as rows rather than thrown,
+    ''' its findings to ResultsTable. Open and review failures are logged as rows rather than thrown,
     ''' and pExcel is left open for the caller.
     ''' </summary>
     Public Sub ProcessWorkbookFile(ByVal pWorkbookPath As String, ByRef pExcel As Excel.Application)
@@ -51,9 +51,9 @@ Friend Module WorkbookReviewer
 
         Try
             oEFTLog = New clsLibraryEFT.ErrorLog
-            ' SelectedGroup names the review stage in progress, so the outer catch can report
+            ' ReviewStage names the review stage in progress, so the outer catch can report
             ' where a workbook failed; it stays empty when failure comes before any review.
-            ApplicationState.SelectedGroup = ""
+            ApplicationState.ReviewStage = ""
 
             ' With events off, the workbook's own open and event macros do not run while it is
             ' scanned. With alerts off, Excel prompts cannot block an unattended run.
@@ -70,81 +70,79 @@ Friend Module WorkbookReviewer
                 ' A locked workbook is recognised only by this English message text; any other
                 ' message is counted as a general open failure.
                 If (Regex.Match(oError.Message, "the\spassword\syou\ssupplied\sis\snot\scorrect", RegexOptions.IgnoreCase)).Success Then
-                    ' TimeoutSeconds is reported in the summary as "Workbook Locked Failure", and
-                    ' TotalPages as "Open Failure".
-                    ApplicationState.TimeoutSeconds += 1
+                    ApplicationState.WorkbookLockedFailures += 1
                     lerr = "Workbook Locked"
                     sLastTextLine = "<Failed!> - Workbook Requires Password!"
                 Else
                     lerr = "Workbook Open Failed"
                     sLastTextLine = "<Failed!> - " & oError.Message & " - " & oError.StackTrace
-                    ApplicationState.TotalPages += 1
+                    ApplicationState.OpenFailures += 1
                 End If
                 ' Any literal "<lerr>" tag is stripped from the message text that goes into the
                 ' Match column.
                 sFoundMatchDescription = Regex.Replace(sLastTextLine, "\<" & lerr & "\>", "")
-                ' PageSize is the running Record number, and Record is a unique, non-null column,
+                ' LogEntryCount is the running Record number, and Record is a unique, non-null column,
                 ' so it must be incremented before every Rows.Add; reusing a value makes Add
                 ' throw. Add arguments follow column order: Record, Workbook, Module, Procedure,
                 ' Pattern, Match, ReviewType.
-                ApplicationState.PageSize += 1
-                ApplicationState.GroupsTable.Rows.Add(ApplicationState.PageSize, pWorkbookPath, "<Failed!>", "<Failed!>", "<Failed!>", sFoundMatchDescription, lerr)
+                ApplicationState.LogEntryCount += 1
+                ApplicationState.ResultsTable.Rows.Add(ApplicationState.LogEntryCount, pWorkbookPath, "<Failed!>", "<Failed!>", "<Failed!>", sFoundMatchDescription, lerr)
                 ' No review runs for a workbook that failed to open; the Finally block still
                 ' closes and releases whatever is open.
                 Return
             End Try
-            If ApplicationState.IsGroupSelected Or ApplicationState.IsResultsVisible Then
-                ApplicationState.SelectedGroup = "LogWorkbookLinks"
+            If ApplicationState.ListWorkbookLinks Or ApplicationState.SearchWorkbookLinks Then
+                ApplicationState.ReviewStage = "LogWorkbookLinks"
                 ReviewWorkbookLinks(oWorkbook)
             End If
-            If ApplicationState.IsRegistered Or ApplicationState.IsSearchRunning Then
-                ApplicationState.SelectedGroup = "LogSheetQueries"
+            If ApplicationState.ListSheetQueries Or ApplicationState.SearchSheetQueries Then
+                ApplicationState.ReviewStage = "LogSheetQueries"
                 LogSheetQueries(oWorkbook)
             End If
-            If ApplicationState.IsFilterApplied Or ApplicationState.IsSearchCancelled Then
-                ApplicationState.SelectedGroup = "LogPivotSources"
+            If ApplicationState.ListPivotSources Or ApplicationState.SearchPivotSources Then
+                ApplicationState.ReviewStage = "LogPivotSources"
                 ReviewPivotSources(oWorkbook)
             End If
-            If ApplicationState.IsExportEnabled Or ApplicationState.IsDataLoaded Then
-                ApplicationState.SelectedGroup = "LogVBAReferences"
+            If ApplicationState.ListVbaReferences Or ApplicationState.SearchVbaReferences Then
+                ApplicationState.ReviewStage = "LogVBAReferences"
                 ReviewVBAReferences(oWorkbook)
             End If
             ' LogSheetNames rethrows its errors. A failure there ends this workbook through the
             ' outer catch, so cell, formula and VBA reviews are skipped; the other reviews log
             ' their own failures and return.
-            If ApplicationState.IsSingleUser Then
-                ApplicationState.SelectedGroup = "LogSheetNames"
+            If ApplicationState.SearchSheetNames Then
+                ApplicationState.ReviewStage = "LogSheetNames"
                 LogSheetNames(oWorkbook)
             End If
-            If ApplicationState.IsConnected Then
-                ' StartTicks restarts for each cell pass so its stop checks count from zero.
-                ApplicationState.StartTicks = 0
-                ApplicationState.SelectedGroup = "LogCellValues"
+            If ApplicationState.SearchCellContents Then
+                ' CellsVisited restarts for each cell pass so its stop checks count from zero.
+                ApplicationState.CellsVisited = 0
+                ApplicationState.ReviewStage = "LogCellValues"
                 LogCellValues(oWorkbook)
             End If
-            If ApplicationState.IsTrialCopy Then
-                ApplicationState.StartTicks = 0
-                ApplicationState.SelectedGroup = "LogFormulaContents"
+            If ApplicationState.SearchCellFormulas Then
+                ApplicationState.CellsVisited = 0
+                ApplicationState.ReviewStage = "LogFormulaContents"
                 LogCellFormulas(oWorkbook)
             End If
-            ' While IsLicenseChecked is set, VBA code is not read. The same flag aborts the line
+            ' While IsStopRequested is set, VBA code is not read. The same flag aborts the line
             ' loop below and the cell and formula scans.
-            If ApplicationState.IsLicenseChecked Then
+            If ApplicationState.IsStopRequested Then
                 'skip VBA code review
-            ElseIf ApplicationState.IsAutoRefresh OrElse ApplicationState.IsSortAscending Then
+            ElseIf ApplicationState.SearchVbaCode OrElse ApplicationState.SearchVbaComments Then
 
-                ApplicationState.SelectedGroup = "ReviewWorkbook"
+                ApplicationState.ReviewStage = "ReviewWorkbook"
                 'read through all of the VBA code
                 oVBProject = oWorkbook.VBProject
                 ' The code in a locked project cannot be read, so one "VBA Locked" row is logged
-                ' instead. PageNumber is reported as "VBA Locked Failure".
+                ' instead.
                 If oVBProject.Protection = Microsoft.Vbe.Interop.vbext_ProjectProtection.vbext_pp_locked Then
-                    ApplicationState.PageNumber += 1
+                    ApplicationState.VbaLockedFailures += 1
                     lerr = "VBA Locked"
                     sLastTextLine = "<Failed!> - VBA Code Requires Password!"
                     sFoundMatchDescription = Regex.Replace(sLastTextLine, "\<" & lerr & "\>", "")
-                    ApplicationState.PageSize += 1
-                    ApplicationState.GroupsTable.Rows.Add(ApplicationState.PageSize, pWorkbookPath, "<Failed!>", "<Failed!>", "<Failed!>", sFoundMatchDescription, lerr)
+                    ApplicationState.LogEntryCount += 1
+                    ApplicationState.ResultsTable.Rows.Add(ApplicationState.LogEntryCount, pWorkbookPath, "<Failed!>", "<Failed!>", "<Failed!>", sFoundMatchDescription, lerr)
                 Else
                     'oVBProject.VBComponents Is a collection; the components of the project
                     '  Stock components include: Document (Workbook), Class, Module, Form(UserForm)
@@ -155,16 +153,16 @@ Friend Module WorkbookReviewer
                         Else
                             bClassModule = False
                         End If
-                        ' Class modules are skipped only with IsLogEnabled ("Skip Class Modules"
+                        ' Class modules are skipped only with SkipClassModules ("Skip Class Modules"
                         ' in the summary); document, standard and form modules are always read.
-                        If ApplicationState.IsLogEnabled And bClassModule Then
+                        If ApplicationState.SkipClassModules And bClassModule Then
                             'class modules are not reviewed
                         Else
                             oCodeModule = oVBComponent.CodeModule
                             sVBComponentName = oVBComponent.Name
                             'CodeModules are collections containing the code lines
                             For iFoundOnLine = 1 To oCodeModule.CountOfLines
-                                If ApplicationState.IsLicenseChecked Then
+                                If ApplicationState.IsStopRequested Then
                                     GoTo CloseWorkbook
                                 End If
                                 sFoundInProcedure = oCodeModule.ProcOfLine(iFoundOnLine, oProcKind)
@@ -172,22 +170,22 @@ Friend Module WorkbookReviewer
                                 sLineCode = oCodeModule.Lines(iFoundOnLine, 1)
                                 If sLineCode.Length > 0 Then
                                     bCommentedCode = (Regex.Match(sLineCode, CommentLinePattern, RegexOptions.IgnoreCase)).Success
-                                    ' A commented line is tested only with IsSortAscending, and an
-                                    ' uncommented line only with IsAutoRefresh.
-                                    If Not ApplicationState.IsSortAscending And bCommentedCode Then
+                                    ' A commented line is tested only with SearchVbaComments, and an
+                                    ' uncommented line only with SearchVbaCode.
+                                    If Not ApplicationState.SearchVbaComments And bCommentedCode Then
                                         'skip commented code
                                         Continue For
-                                    ElseIf Not ApplicationState.IsAutoRefresh And Not bCommentedCode Then
+                                    ElseIf Not ApplicationState.SearchVbaCode And Not bCommentedCode Then
                                         'skip un-commented code
                                         Continue For
                                     End If
 
-                                    If ApplicationState.IsAutoRefresh OrElse ApplicationState.IsSortAscending Then
+                                    If ApplicationState.SearchVbaCode OrElse ApplicationState.SearchVbaComments Then
                                         sLastTextLine = Nothing
                                         ' Every pattern that matches adds its own row for this
                                         ' line. Unlike the other reviews, there is no jump out
                                         ' after the first match.
-                                        For Each drPattern In ApplicationState.SearchResultsTable.Rows
+                                        For Each drPattern In ApplicationState.PatternsTable.Rows
                                             sRegExPattern = CStr(drPattern.Item("RegExPattern"))
                                             sRegExDescription = drPattern.Item("RegExDescription").ToString
                                             ' An invalid library pattern throws here, and the
@@ -201,14 +199,14 @@ Friend Module WorkbookReviewer
                                                 sMatchedText = "<RegEx Match>"
                                                 sLastTextLine = String.Format("'{0}{1}{2}", "<???>", sMatchedText, Nothing)
                                                 sFoundMatchPattern = sRegExDescription & ": " & sRegExPattern
-                                                ApplicationState.ResultCount += 1
+                                                ApplicationState.RegExMatchCount += 1
                                                 sFoundMatchDescription = Regex.Replace(sLastTextLine, "\<" & lerr & "\>", "")
                                                 sTrimmedLine = sLineCode.Trim
-                                                ApplicationState.PageSize += 1
+                                                ApplicationState.LogEntryCount += 1
                                                 ' The Match column holds the whole trimmed code
                                                 ' line, not the matched substring, and the Module
                                                 ' and Procedure columns locate it.
-                                                ApplicationState.GroupsTable.Rows.Add(ApplicationState.PageSize, pWorkbookPath, sVBComponentName, sFoundInProcedure, sFoundMatchPattern, sTrimmedLine, lerr)
+                                                ApplicationState.ResultsTable.Rows.Add(ApplicationState.LogEntryCount, pWorkbookPath, sVBComponentName, sFoundInProcedure, sFoundMatchPattern, sTrimmedLine, lerr)
                                             End If
                                         Next
                                     End If
@@ -225,13 +223,13 @@ CloseWorkbook:
             oWorkbook.Close(SaveChanges:=False)
 
         Catch oError As Exception
-            ' The Module column of this row carries SelectedGroup, the review stage that failed.
-            ApplicationState.RetryCount += 1
+            ' The Module column of this row carries ReviewStage, the review stage that failed.
+            ApplicationState.OtherFailures += 1
             lerr = "Failed Processing Workbook"
             sLastTextLine = "<Failed!> - " & oError.Message & " - " & oError.StackTrace
             sFoundMatchDescription = Regex.Replace(sLastTextLine, "\<" & lerr & "\>", "")
-            ApplicationState.PageSize += 1
-            ApplicationState.GroupsTable.Rows.Add(ApplicationState.PageSize, pWorkbookPath, ApplicationState.SelectedGroup, "<Failed!>", "<Failed!>", sFoundMatchDescription, lerr)
+            ApplicationState.LogEntryCount += 1
+            ApplicationState.ResultsTable.Rows.Add(ApplicationState.LogEntryCount, pWorkbookPath, ApplicationState.ReviewStage, "<Failed!>", "<Failed!>", sFoundMatchDescription, lerr)
             Return
 
         Finally
@@ -307,12 +305,12 @@ CloseWorkbook:
     ''' <summary>
     ''' Jet 4.0 is a 32-bit OLE DB provider, so the process must run as x86. The reader is fully
     ''' copied into a disconnected DataTable before the connection closes.
-    ''' sDatabase, or else ApplicationState.CurrentUser, supplies the database file path, and pValue
+    ''' sDatabase, or else ApplicationState.RegExLibraryPath, supplies the database file path, and pValue
     ''' the value of the statement's "?" when given.
     ''' </summary>
     Public Function ExecuteAccessQuery(ByVal SQLStatement As String, Optional ByVal sDatabase As String = Nothing, Optional ByVal pValue As Object = Nothing) As DataTable
 
-        Dim connString As String = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & If(sDatabase, ApplicationState.CurrentUser) & ";"
+        Dim connString As String = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & If(sDatabase, ApplicationState.RegExLibraryPath) & ";"
         Using dbConnect As New OleDb.OleDbConnection(connString)
             dbConnect.Open()
             Dim dbCmd As New OleDb.OleDbCommand
@@ -347,7 +345,7 @@ CloseWorkbook:
 #Region "Log Review Type"
 
     ''' <summary>
-    ''' Reloads SearchResultsTable from the library query, ordered by description, and logs each
+    ''' Reloads PatternsTable from the library query, ordered by description, and logs each
     ''' pattern as a "RegEx Library" row.
     ''' </summary>
     Public Sub LoadRegExPatterns()
@@ -363,14 +361,14 @@ CloseWorkbook:
         Dim lerr As String = Nothing
         sEnabled = ""
 
-        If ApplicationState.SearchResultsTable IsNot Nothing Then ApplicationState.SearchResultsTable.Clear()
+        If ApplicationState.PatternsTable IsNot Nothing Then ApplicationState.PatternsTable.Clear()
         Dim sSQL As String
         sSQL = ""
         sSQL &= " SELECT *"
         sSQL &= " FROM qryRegExPatternsWithGroup"
         sSQL &= " ORDER BY RegExDescription Asc"
-        ApplicationState.SearchResultsTable = ExecuteAccessQuery(sSQL)
-        For Each drPattern In ApplicationState.SearchResultsTable.Rows
+        ApplicationState.PatternsTable = ExecuteAccessQuery(sSQL)
+        For Each drPattern In ApplicationState.PatternsTable.Rows
             '[GroupName]
             '[GroupDescription]
             '[RegExPattern]
@@ -388,17 +386,17 @@ CloseWorkbook:
             Else
                 sEnabled = "<NO>"
             End If
-            ApplicationState.PageSize += 1
+            ApplicationState.LogEntryCount += 1
             ' Row layout for library rows: Workbook holds the database path, Module the
             ' description, Procedure the Enabled flag as <YES> or <NO>, and Match the group
             ' description.
-            ApplicationState.GroupsTable.Rows.Add(ApplicationState.PageSize, ApplicationState.CurrentUser, sRegExDescription, sEnabled, sRegExPattern, sGroupDescription, lerr)
+            ApplicationState.ResultsTable.Rows.Add(ApplicationState.LogEntryCount, ApplicationState.RegExLibraryPath, sRegExDescription, sEnabled, sRegExPattern, sGroupDescription, lerr)
         Next
 
     End Sub
 
     ''' <summary>
-    ''' Lists or matches each worksheet query table. With IsSearchRunning, only the first matching
+    ''' Lists or matches each worksheet query table. With SearchSheetQueries, only the first matching
     ''' pattern logs a row; otherwise every query is listed.
     ''' </summary>
     Private Sub LogSheetQueries(ByRef pWorkbook As Excel.Workbook)
@@ -430,8 +428,8 @@ CloseWorkbook:
                     sCleanSourceData = Regex.Replace(sSourceData, "[\x0A\x0D]", " ")
                     sCleanSourceData = Regex.Replace(sCleanSourceData, "[\x09]", " ")
 
-                    If ApplicationState.IsSearchRunning Then
-                        For Each drPattern In ApplicationState.SearchResultsTable.Rows
+                    If ApplicationState.SearchSheetQueries Then
+                        For Each drPattern In ApplicationState.PatternsTable.Rows
                             sRegExPattern = CStr(drPattern.Item("RegExPattern"))
                             sRegExDescription = CStr(drPattern.Item("RegExDescription"))
                             bMatched = Regex.IsMatch(sCleanSourceData, sRegExPattern, RegexOptions.IgnoreCase)
@@ -439,9 +437,9 @@ CloseWorkbook:
                                 lerr = "Wks Query Match"
                                 sMatchedText = "<Wks Query Match>"
                                 sLastTextLine = String.Format("'{0}{1}{2}", "<???>", sMatchedText, Nothing)
-                                ApplicationState.PageSize += 1
-                                ApplicationState.GroupsTable.Rows.Add(ApplicationState.PageSize, pWorkbook.FullName, oWorksheet.Name, oQueryTable.Name, sRegExPattern, sCleanSourceData, lerr)
-                                ApplicationState.ResultCount += 1
+                                ApplicationState.LogEntryCount += 1
+                                ApplicationState.ResultsTable.Rows.Add(ApplicationState.LogEntryCount, pWorkbook.FullName, oWorksheet.Name, oQueryTable.Name, sRegExPattern, sCleanSourceData, lerr)
+                                ApplicationState.RegExMatchCount += 1
                                 GoTo nxq
                             End If
                         Next
@@ -450,19 +448,19 @@ nxq:
                         lerr = "Wks Query List"
                         sMatchedText = "<Wks Query List>"
                         sLastTextLine = String.Format("'{0}{1}{2}", "<???>", sMatchedText, Nothing)
-                        ApplicationState.PageSize += 1
-                        ApplicationState.GroupsTable.Rows.Add(ApplicationState.PageSize, pWorkbook.FullName, oWorksheet.Name, oQueryTable.Name, "<List All>", sCleanSourceData, lerr)
+                        ApplicationState.LogEntryCount += 1
+                        ApplicationState.ResultsTable.Rows.Add(ApplicationState.LogEntryCount, pWorkbook.FullName, oWorksheet.Name, oQueryTable.Name, "<List All>", sCleanSourceData, lerr)
                     End If
                 Next
             Next
             Return
         Catch oError As Exception
-            ' MaxRows is reported as "Worksheet Query Failure"; pivot and link access failures add
-            ' to it too. One failure stops the remaining sheets of this workbook.
-            ApplicationState.MaxRows += 1
+            ' Pivot and link access failures are counted here too. One failure stops the remaining
+            ' sheets of this workbook.
+            ApplicationState.WorksheetQueryFailures += 1
             lerr = "Worksheet Query Access Failed"
-            ApplicationState.PageSize += 1
-            ApplicationState.GroupsTable.Rows.Add(ApplicationState.PageSize, pWorkbook.FullName, oWorksheet.Name, "<Failed!>", "<Failed!>", oError.Message, lerr)
+            ApplicationState.LogEntryCount += 1
+            ApplicationState.ResultsTable.Rows.Add(ApplicationState.LogEntryCount, pWorkbook.FullName, oWorksheet.Name, "<Failed!>", "<Failed!>", oError.Message, lerr)
             Return
         Finally
             ReleaseComObject(oWorksheet)
@@ -475,7 +473,7 @@ nxq:
 #Region "Log VBA References"
 
     ''' <summary>
-    ''' Lists or matches VBA project references. With IsDataLoaded, only the first matching pattern
+    ''' Lists or matches VBA project references. With SearchVbaReferences, only the first matching pattern
     ''' per reference logs a row, and reading errors are not logged.
     ''' </summary>
     Private Sub ReviewVBAReferences(ByRef pWorkbook As Excel.Workbook)
@@ -525,8 +523,8 @@ nxq:
                     If m.Success Then
                         sMatchName = m.Groups("File").Value
                     End If
-                    If ApplicationState.IsDataLoaded Then
-                        For Each drPattern In ApplicationState.SearchResultsTable.Rows
+                    If ApplicationState.SearchVbaReferences Then
+                        For Each drPattern In ApplicationState.PatternsTable.Rows
                             sRegExPattern = CStr(drPattern.Item("RegExPattern"))
                             sRegExDescription = CStr(drPattern.Item("RegExDescription"))
                             bMatched = Regex.IsMatch(sMatchName, sRegExPattern, RegexOptions.IgnoreCase)
@@ -534,30 +532,30 @@ nxq:
                                 lerr = "Ref. Match"
                                 sMatchedText = "<Ref. Match>"
                                 sLastTextLine = String.Format("'{0}{1}{2}", "<???>", sMatchedText, Nothing)
-                                ApplicationState.PageSize += 1
+                                ApplicationState.LogEntryCount += 1
                                 ' Module holds the reference name, and Procedure its description,
                                 ' or <Broken!> for a broken reference.
-                                ApplicationState.GroupsTable.Rows.Add(ApplicationState.PageSize, pWorkbook.FullName, sMatchName, sMatchAlias, sRegExDescription & ": " & sRegExPattern, sMatchName, lerr)
-                                ApplicationState.ResultCount += 1
+                                ApplicationState.ResultsTable.Rows.Add(ApplicationState.LogEntryCount, pWorkbook.FullName, sMatchName, sMatchAlias, sRegExDescription & ": " & sRegExPattern, sMatchName, lerr)
+                                ApplicationState.RegExMatchCount += 1
                                 GoTo nxt
                             End If
                         Next
 nxt:
                     Else
-                        ApplicationState.PageSize += 1
-                        ApplicationState.GroupsTable.Rows.Add(ApplicationState.PageSize, pWorkbook.FullName, sMatchName, sMatchAlias, "<List All>", "", lerr)
+                        ApplicationState.LogEntryCount += 1
+                        ApplicationState.ResultsTable.Rows.Add(ApplicationState.LogEntryCount, pWorkbook.FullName, sMatchName, sMatchAlias, "<List All>", "", lerr)
                     End If
                 Catch oError As Exception
-                    If ApplicationState.IsDataLoaded = False Then
-                        ApplicationState.PageSize += 1
-                        ApplicationState.GroupsTable.Rows.Add(ApplicationState.PageSize, pWorkbook.FullName, "<Can't read VBA Reference>", "<NOT Registered!>", sMatchPath, "", lerr)
+                    If ApplicationState.SearchVbaReferences = False Then
+                        ApplicationState.LogEntryCount += 1
+                        ApplicationState.ResultsTable.Rows.Add(ApplicationState.LogEntryCount, pWorkbook.FullName, "<Can't read VBA Reference>", "<NOT Registered!>", sMatchPath, "", lerr)
                     End If
                 End Try
             Next
         Catch oError As Exception
-            If ApplicationState.IsDataLoaded = False Then
-                ApplicationState.PageSize += 1
-                ApplicationState.GroupsTable.Rows.Add(ApplicationState.PageSize, pWorkbook.FullName, "<Can't read VBA Reference>", "<Reason Unknown!>", "N/A", oError.Message, lerr)
+            If ApplicationState.SearchVbaReferences = False Then
+                ApplicationState.LogEntryCount += 1
+                ApplicationState.ResultsTable.Rows.Add(ApplicationState.LogEntryCount, pWorkbook.FullName, "<Can't read VBA Reference>", "<Reason Unknown!>", "N/A", oError.Message, lerr)
             End If
         End Try
 
@@ -577,7 +575,7 @@ nxt:
         Dim sThisErrorMsg As String = ""
         Dim sRegExDescription As String
         Dim sRegExPattern As String
-        For Each drPattern In ApplicationState.SearchResultsTable.Rows
+        For Each drPattern In ApplicationState.PatternsTable.Rows
             sRegExPattern = CStr(drPattern.Item("RegExPattern"))
             sRegExDescription = drPattern.Item("RegExDescription").ToString
             Try
@@ -592,8 +590,8 @@ nxt:
     End Function
 
     ''' <summary>
-    ''' Deletes every row of tblRegExMatchLog in RegExLibrary.mde under the SelectedFileName folder,
-    ''' and throws when that file is missing.
+    ''' Deletes every row of tblRegExMatchLog in RegExLibrary.mde in RegExLibraryFolder, and
+    ''' throws when that file is missing.
     ''' </summary>
     Public Sub ClearRegExMatchLog()
 
@@ -610,7 +608,7 @@ nxt:
             'Get details for the Microsoft Access database:
             '  File path
             '  File name
-            Dim sDatabasePath As String = ApplicationState.SelectedFileName
+            Dim sDatabasePath As String = ApplicationState.RegExLibraryFolder
             sDatabaseFileName = "RegExLibrary.mde"
             sConfidentialDatabase = sDatabasePath & "\" & sDatabaseFileName
             If File.Exists(sConfidentialDatabase) = False Then
@@ -645,8 +643,8 @@ nxt:
 #End Region
 
     ''' <summary>
-    ''' Writes every results row to tblRegExMatchLog in RegExLibrary.mde under the SelectedFileName
-    ''' folder, and throws when that file is missing.
+    ''' Writes every results row to tblRegExMatchLog in RegExLibrary.mde in RegExLibraryFolder,
+    ''' and throws when that file is missing.
     ''' </summary>
     Public Sub SaveRegExMatchLog()
         'Log details of every regex match in the log table in the confidential database
@@ -675,7 +673,7 @@ nxt:
             'Get details for the Microsoft Access database:
             '  File path
             '  File name
-            sDatabasePath = ApplicationState.SelectedFileName
+            sDatabasePath = ApplicationState.RegExLibraryFolder
             sDatabaseFileName = "RegExLibrary.mde"
             sConfidentialDatabase = sDatabasePath & "\" & sDatabaseFileName
             If File.Exists(sConfidentialDatabase) = False Then
@@ -690,7 +688,7 @@ nxt:
             dbCmd.Connection = dbConnect
 
             'Add each match found to the log
-            For Each drMatches In ApplicationState.GroupsTable.Rows
+            For Each drMatches In ApplicationState.ResultsTable.Rows
                 ' GetTrimmedValueOrDefault turns DBNull, Nothing and whitespace-only values into
                 ' "" before they are trimmed.
                 sPattern = Trim(CStr(GetTrimmedValueOrDefault(drMatches.Item("Pattern"), "")))
@@ -774,7 +772,7 @@ nxt:
 
             ' This replaces the results table, discarding its earlier rows. Workbook and Module
             ' reject null, so every Rows.Add must supply both.
-            ApplicationState.GroupsTable = New DataTable
+            ApplicationState.ResultsTable = New DataTable
 
             'WRITE LOG COLS
             Dim colLog As DataColumn
@@ -785,7 +783,7 @@ nxt:
             colLog.Unique = True
             colLog.AllowDBNull = False
             colLog.ReadOnly = False
-            ApplicationState.GroupsTable.Columns.Add(colLog)
+            ApplicationState.ResultsTable.Columns.Add(colLog)
 
             colLog = New DataColumn()
             colLog.ColumnName = "Workbook"
@@ -793,7 +791,7 @@ nxt:
             colLog.Unique = False
             colLog.AllowDBNull = False
             colLog.ReadOnly = False
-            ApplicationState.GroupsTable.Columns.Add(colLog)
+            ApplicationState.ResultsTable.Columns.Add(colLog)
 
             colLog = New DataColumn()
             colLog.ColumnName = "Module"
@@ -801,7 +799,7 @@ nxt:
             colLog.Unique = False
             colLog.AllowDBNull = False
             colLog.ReadOnly = False
-            ApplicationState.GroupsTable.Columns.Add(colLog)
+            ApplicationState.ResultsTable.Columns.Add(colLog)
 
             colLog = New DataColumn()
             colLog.ColumnName = "Procedure"
@@ -809,7 +807,7 @@ nxt:
             colLog.Unique = False
             colLog.AllowDBNull = True
             colLog.ReadOnly = False
-            ApplicationState.GroupsTable.Columns.Add(colLog)
+            ApplicationState.ResultsTable.Columns.Add(colLog)
 
             colLog = New DataColumn()
             colLog.ColumnName = "Pattern"
@@ -817,7 +815,7 @@ nxt:
             colLog.Unique = False
             colLog.AllowDBNull = True
             colLog.ReadOnly = False
-            ApplicationState.GroupsTable.Columns.Add(colLog)
+            ApplicationState.ResultsTable.Columns.Add(colLog)
 
             colLog = New DataColumn()
             colLog.ColumnName = "Match"
@@ -825,7 +823,7 @@ nxt:
             colLog.Unique = False
             colLog.AllowDBNull = True
             colLog.ReadOnly = False
-            ApplicationState.GroupsTable.Columns.Add(colLog)
+            ApplicationState.ResultsTable.Columns.Add(colLog)
 
             colLog = New DataColumn()
             colLog.ColumnName = "ReviewType"
@@ -833,7 +831,7 @@ nxt:
             colLog.Unique = False
             colLog.AllowDBNull = True
             colLog.ReadOnly = False
-            ApplicationState.GroupsTable.Columns.Add(colLog)
+            ApplicationState.ResultsTable.Columns.Add(colLog)
 
         Catch oError As Exception
             Throw oError
@@ -903,16 +901,16 @@ nxt:
                 sUserWorksheetName = oWorksheet.Name
                 sWorksheetCodeName = oWorksheet.CodeName
                 sLastTextLine = String.Format("'{0}{1}{2}", "<???>", sMatchedText, Nothing)
-                For Each drPattern In ApplicationState.SearchResultsTable.Rows
+                For Each drPattern In ApplicationState.PatternsTable.Rows
                     sRegExPattern = CStr(drPattern.Item("RegExPattern"))
                     sRegExDescription = CStr(drPattern.Item("RegExDescription"))
                     bMatched = Regex.IsMatch(sUserWorksheetName, sRegExPattern, RegexOptions.IgnoreCase)
                     If bMatched Then
                         sLastTextLine = String.Format("'{0}{1}{2}", "<???>", sMatchedText, Nothing)
                         sFoundMatchDescription = sRegExDescription & "/" & sRegExPattern
-                        ApplicationState.PageSize += 1
-                        ApplicationState.GroupsTable.Rows.Add(ApplicationState.PageSize, pWorkbook.FullName, sUserWorksheetName, "N/A", sRegExDescription & ": " & sRegExPattern, "N/A", lerr)
-                        ApplicationState.ResultCount += 1
+                        ApplicationState.LogEntryCount += 1
+                        ApplicationState.ResultsTable.Rows.Add(ApplicationState.LogEntryCount, pWorkbook.FullName, sUserWorksheetName, "N/A", sRegExDescription & ": " & sRegExPattern, "N/A", lerr)
+                        ApplicationState.RegExMatchCount += 1
                         GoTo nxt
                     End If
                 Next
@@ -1006,7 +1004,7 @@ nxt:
             sMatchedText = "<Cell Value Match>"
             sLastTextLine = String.Format("'{0}{1}{2}", "<???>", sMatchedText, Nothing)
 
-            If ApplicationState.IsSaveRequired Then
+            If ApplicationState.OneCellMatchPerWorksheet Then
                 lReportTenthProgress = 10
             Else
                 lReportTenthProgress = 100
@@ -1052,15 +1050,15 @@ nxt:
                     vCellArray = CType(rngCells.Value, Object(,))
                     For iCell_Row = 1 To lMaxRow
                         For iCell_Col = 1 To lMaxCol
-                            ' StartTicks counts cells visited across all sheets. The stop flag is
+                            ' CellsVisited counts cells visited across all sheets. The stop flag is
                             ' only checked every lReportTenthProgress cells: every 10 with
-                            ' IsSaveRequired, otherwise every 100.
-                            ApplicationState.StartTicks += 1
-                            If ApplicationState.StartTicks Mod lReportTenthProgress = 0 Then
-                                ' IsLicenseChecked acts as the stop request. Exit Sub abandons the
+                            ' OneCellMatchPerWorksheet, otherwise every 100.
+                            ApplicationState.CellsVisited += 1
+                            If ApplicationState.CellsVisited Mod lReportTenthProgress = 0 Then
+                                ' A stop request ends the scan here: Exit Sub abandons the
                                 ' remaining cells without a log row, while the Finally block still
                                 ' releases the COM objects.
-                                If ApplicationState.IsLicenseChecked Then
+                                If ApplicationState.IsStopRequested Then
                                     'exit from the thread
                                     Exit Sub
                                 End If
@@ -1075,7 +1073,7 @@ nxt:
                                 sCell_Value = vCellArray(iCell_Row, iCell_Col).ToString
                             End If
                             If sCell_Value.Length > 0 Then
-                                For Each drPattern In ApplicationState.SearchResultsTable.Rows
+                                For Each drPattern In ApplicationState.PatternsTable.Rows
                                     sRegExPattern = CStr(drPattern.Item("RegExPattern"))
                                     sRegExDescription = CStr(drPattern.Item("RegExDescription"))
                                     bMatched = Regex.IsMatch(sCell_Value, sRegExPattern, RegexOptions.IgnoreCase)
@@ -1084,16 +1082,16 @@ nxt:
                                         sMatchedPattern = sRegExDescription & "/" & sRegExPattern
                                         sMatchedValue = sCell_Value.Trim
                                         sFoundInCell = oRange.Address
-                                        ApplicationState.PageSize += 1
-                                        ApplicationState.GroupsTable.Rows.Add(ApplicationState.PageSize, pWorkbook.FullName, sWorksheetName, sFoundInCell, sRegExDescription & ": " & sRegExPattern, sMatchedValue, lerr)
-                                        ApplicationState.ResultCount += 1
-                                        ' With IsSaveRequired off, Exit For leaves only the
+                                        ApplicationState.LogEntryCount += 1
+                                        ApplicationState.ResultsTable.Rows.Add(ApplicationState.LogEntryCount, pWorkbook.FullName, sWorksheetName, sFoundInCell, sRegExDescription & ": " & sRegExPattern, sMatchedValue, lerr)
+                                        ApplicationState.RegExMatchCount += 1
+                                        ' With OneCellMatchPerWorksheet off, Exit For leaves only the
                                         ' pattern loop and moves to the next cell, so there is at
                                         ' most one row per cell. With it on, GoTo ends the
                                         ' worksheet, so there is at most one row per worksheet.
                                         ' The summary labels this flag "Limit to One Match Per
                                         ' Worksheet".
-                                        If ApplicationState.IsSaveRequired = False Then
+                                        If ApplicationState.OneCellMatchPerWorksheet = False Then
                                             Exit For
                                         Else
                                             GoTo nxt
@@ -1109,8 +1107,8 @@ nxt:
             Return
         Catch oError As Exception
             lerr = "Match Cell Values Failed"
-            ApplicationState.PageSize += 1
-            ApplicationState.GroupsTable.Rows.Add(ApplicationState.PageSize, pWorkbook.FullName, sWorksheetName, "<Failed!>", "<Failed!>", "<Failed!>", lerr)
+            ApplicationState.LogEntryCount += 1
+            ApplicationState.ResultsTable.Rows.Add(ApplicationState.LogEntryCount, pWorkbook.FullName, sWorksheetName, "<Failed!>", "<Failed!>", "<Failed!>", lerr)
             Return
         Finally
             ReleaseComObject(rngCells)
@@ -1126,7 +1124,7 @@ nxt:
 #Region "log pivot sources"
 
     ''' <summary>
-    ''' Lists or matches each pivot table's SourceData. With IsSearchCancelled, only the first
+    ''' Lists or matches each pivot table's SourceData. With SearchPivotSources, only the first
     ''' matching pattern per pivot logs a row.
     ''' </summary>
     Private Sub ReviewPivotSources(ByRef pWorkbook As Excel.Workbook)
@@ -1163,8 +1161,8 @@ nxt:
                         'These regex searches account for formatting tabs and line breaks
                         sQuerySQL = Regex.Replace(sSourceData, "[\x0A\x0D]", " ")
                         sQuerySQL = Regex.Replace(sQuerySQL, "[\x09]", " ")
-                        If ApplicationState.IsSearchCancelled Then
-                            For Each drPattern In ApplicationState.SearchResultsTable.Rows
+                        If ApplicationState.SearchPivotSources Then
+                            For Each drPattern In ApplicationState.PatternsTable.Rows
                                 sRegExPattern = CStr(drPattern.Item("RegExPattern"))
                                 sRegExDescription = CStr(drPattern.Item("RegExDescription"))
                                 bMatched = Regex.IsMatch(sQuerySQL, sRegExPattern, RegexOptions.IgnoreCase)
@@ -1172,9 +1170,9 @@ nxt:
                                     lerr = "Pivot Source Match"
                                     sMatchedText = "<Pivot Source Match>"
                                     sLastTextLine = String.Format("'{0}{1}{2}", "<???>", sMatchedText, Nothing)
-                                    ApplicationState.PageSize += 1
-                                    ApplicationState.GroupsTable.Rows.Add(ApplicationState.PageSize, pWorkbook.FullName, oWorksheet.Name, sPivotName, sRegExPattern, sQuerySQL, lerr)
-                                    ApplicationState.ResultCount += 1
+                                    ApplicationState.LogEntryCount += 1
+                                    ApplicationState.ResultsTable.Rows.Add(ApplicationState.LogEntryCount, pWorkbook.FullName, oWorksheet.Name, sPivotName, sRegExPattern, sQuerySQL, lerr)
+                                    ApplicationState.RegExMatchCount += 1
                                     GoTo nxt
                                 End If
                             Next
@@ -1183,8 +1181,8 @@ nxt:
                             lerr = "Pivot Source List"
                             sMatchedText = "<Pivot Source List>"
                             sLastTextLine = String.Format("'{0}{1}{2}", "<???>", sMatchedText, Nothing)
-                            ApplicationState.PageSize += 1
-                            ApplicationState.GroupsTable.Rows.Add(ApplicationState.PageSize, pWorkbook.FullName, oWorksheet.Name, sPivotName, "<List All>", sQuerySQL, lerr)
+                            ApplicationState.LogEntryCount += 1
+                            ApplicationState.ResultsTable.Rows.Add(ApplicationState.LogEntryCount, pWorkbook.FullName, oWorksheet.Name, sPivotName, "<List All>", sQuerySQL, lerr)
                         End If
                     Else
                         'may have a connection string (as well as SQL...)
@@ -1193,8 +1191,8 @@ nxt:
                         sQuerySQL = Regex.Replace(sProvider, "[\x0A\x0D]", " ")
                         sQuerySQL = Regex.Replace(sQuerySQL, "[\x09]", " ")
                         cCommands.Add(sQuerySQL)
-                        If ApplicationState.IsSearchCancelled Then
-                            For Each drPattern In ApplicationState.SearchResultsTable.Rows
+                        If ApplicationState.SearchPivotSources Then
+                            For Each drPattern In ApplicationState.PatternsTable.Rows
                                 sRegExPattern = CStr(drPattern.Item("RegExPattern"))
                                 sRegExDescription = CStr(drPattern.Item("RegExDescription"))
                                 bMatched = Regex.IsMatch(sQuerySQL, sRegExPattern, RegexOptions.IgnoreCase)
@@ -1202,9 +1200,9 @@ nxt:
                                     lerr = "Pivot Source Match"
                                     sMatchedText = "<Pivot Source Match>"
                                     sLastTextLine = String.Format("'{0}{1}{2}", "<???>", sMatchedText, Nothing)
-                                    ApplicationState.PageSize += 1
-                                    ApplicationState.GroupsTable.Rows.Add(ApplicationState.PageSize, pWorkbook.FullName, oWorksheet.Name, sPivotName, sRegExPattern, sQuerySQL, lerr)
-                                    ApplicationState.ResultCount += 1
+                                    ApplicationState.LogEntryCount += 1
+                                    ApplicationState.ResultsTable.Rows.Add(ApplicationState.LogEntryCount, pWorkbook.FullName, oWorksheet.Name, sPivotName, sRegExPattern, sQuerySQL, lerr)
+                                    ApplicationState.RegExMatchCount += 1
                                     GoTo nxn
                                 End If
                             Next
@@ -1213,8 +1211,8 @@ nxn:
                             lerr = "Pivot Source List"
                             sMatchedText = "<Pivot Source List>"
                             sLastTextLine = String.Format("'{0}{1}{2}", "<???>", sMatchedText, Nothing)
-                            ApplicationState.PageSize += 1
-                            ApplicationState.GroupsTable.Rows.Add(ApplicationState.PageSize, pWorkbook.FullName, oWorksheet.Name, sPivotName, "<List All>", sQuerySQL, lerr)
+                            ApplicationState.LogEntryCount += 1
+                            ApplicationState.ResultsTable.Rows.Add(ApplicationState.LogEntryCount, pWorkbook.FullName, oWorksheet.Name, sPivotName, "<List All>", sQuerySQL, lerr)
                         End If
                     End If
                 Next
@@ -1223,10 +1221,10 @@ nxn:
         Catch oError As Exception
             ' Counted with the query failures in the summary. One failure stops the remaining
             ' sheets of this workbook.
-            ApplicationState.MaxRows += 1
+            ApplicationState.WorksheetQueryFailures += 1
             lerr = "Pivot Source Access Failed"
-            ApplicationState.PageSize += 1
-            ApplicationState.GroupsTable.Rows.Add(ApplicationState.PageSize, pWorkbook.FullName, oWorksheet.Name, "<Failed!>", "<Failed!>", oError.Message, lerr)
+            ApplicationState.LogEntryCount += 1
+            ApplicationState.ResultsTable.Rows.Add(ApplicationState.LogEntryCount, pWorkbook.FullName, oWorksheet.Name, "<Failed!>", "<Failed!>", oError.Message, lerr)
             Return
         Finally
             ReleaseComObject(oPivotTable)
@@ -1266,42 +1264,42 @@ nxn:
             "VBA Locked Failure: {5}<vbCrLf>" & _
             "Workbook Locked Failure: {6}<vbCrLf>" & _
             "Open Failure: {7}<vbCrLf>" & _
-            "Worksheet Query Failure: {8}", ApplicationState.DefaultGroupName, ApplicationState.RowsProcessed.ToString, ApplicationState.EndTicks.ToString, ApplicationState.PageSize.ToString, ApplicationState.ResultCount.ToString, ApplicationState.PageNumber.ToString, ApplicationState.TimeoutSeconds.ToString, ApplicationState.TotalPages.ToString, ApplicationState.MaxRows.ToString)
-        ApplicationState.PageSize += 1
-        ApplicationState.GroupsTable.Rows.Add(ApplicationState.PageSize, ApplicationState.CurrentUser, "SummaryInfo", "", "", sSourceData, lerr)
+            "Worksheet Query Failure: {8}", ApplicationState.RootFolderOrFile, ApplicationState.WorkbooksReviewed.ToString, ApplicationState.ElapsedSeconds.ToString, ApplicationState.LogEntryCount.ToString, ApplicationState.RegExMatchCount.ToString, ApplicationState.VbaLockedFailures.ToString, ApplicationState.WorkbookLockedFailures.ToString, ApplicationState.OpenFailures.ToString, ApplicationState.WorksheetQueryFailures.ToString)
+        ApplicationState.LogEntryCount += 1
+        ApplicationState.ResultsTable.Rows.Add(ApplicationState.LogEntryCount, ApplicationState.RegExLibraryPath, "SummaryInfo", "", "", sSourceData, lerr)
 
         'Logging user settings for later review
         ReDim aOptions(16)
-        If ApplicationState.IsDebugMode Then
+        If ApplicationState.UseAdHocPattern Then
             aOptions(0) = "User RegEx Pattern"
         Else
             aOptions(0) = "RegEx Library"
         End If
-        aOptions(1) = ApplicationState.IsWebsiteReachable.ToString
-        aOptions(2) = ApplicationState.IsRegistered.ToString
-        aOptions(3) = ApplicationState.IsGroupSelected.ToString
-        aOptions(4) = ApplicationState.IsFilterApplied.ToString
-        aOptions(5) = ApplicationState.IsExportEnabled.ToString
-        aOptions(6) = ApplicationState.IsAutoRefresh.ToString
-        aOptions(7) = ApplicationState.IsSearchRunning.ToString
-        aOptions(8) = ApplicationState.IsResultsVisible.ToString
-        aOptions(9) = ApplicationState.IsSearchCancelled.ToString
-        aOptions(10) = ApplicationState.IsDataLoaded.ToString
-        aOptions(11) = ApplicationState.IsSortAscending.ToString
-        aOptions(12) = ApplicationState.IsSingleUser.ToString
-        aOptions(13) = ApplicationState.IsConnected.ToString
-        aOptions(14) = ApplicationState.IsSaveRequired.ToString
-        aOptions(15) = ApplicationState.IsLogEnabled.ToString
-        aOptions(16) = ApplicationState.IsFirstRun.ToString
+        aOptions(1) = ApplicationState.ListRegExLibrary.ToString
+        aOptions(2) = ApplicationState.ListSheetQueries.ToString
+        aOptions(3) = ApplicationState.ListWorkbookLinks.ToString
+        aOptions(4) = ApplicationState.ListPivotSources.ToString
+        aOptions(5) = ApplicationState.ListVbaReferences.ToString
+        aOptions(6) = ApplicationState.SearchVbaCode.ToString
+        aOptions(7) = ApplicationState.SearchSheetQueries.ToString
+        aOptions(8) = ApplicationState.SearchWorkbookLinks.ToString
+        aOptions(9) = ApplicationState.SearchPivotSources.ToString
+        aOptions(10) = ApplicationState.SearchVbaReferences.ToString
+        aOptions(11) = ApplicationState.SearchVbaComments.ToString
+        aOptions(12) = ApplicationState.SearchSheetNames.ToString
+        aOptions(13) = ApplicationState.SearchCellContents.ToString
+        aOptions(14) = ApplicationState.OneCellMatchPerWorksheet.ToString
+        aOptions(15) = ApplicationState.SkipClassModules.ToString
+        aOptions(16) = ApplicationState.ClearLogBeforeRun.ToString
         sOptions = String.Format("RegEx Pattern Source: {0}<vbCrLf>List RegEx Library: {1}<vbCrLf>List Sheet Queries: {2}<vbCrLf>List Workbook Links: {3}<vbCrLf>List Pivot Sourcedata: {4}<vbCrLf>List VBA References: {5}<vbCrLf>Search VBA Code: {6}<vbCrLf>Search Sheet Queries: {7}<vbCrLf>Search Workbook Links: {8}<vbCrLf>Search Pivot Sourcedata: {9}<vbCrLf>Search VBA References: {10}<vbCrLf>Search VBA Comments: {11}<vbCrLf>Search Sheet Names: {12}<vbCrLf>Search Cell Contents: {13}<vbCrLf>Limit to One Match Per Worksheet: {14}<vbCrLf>Skip Class Modules: {15}<vbCrLf>Clear Log Before Run: {16}",
                              aOptions(0), aOptions(1), aOptions(2), aOptions(3), aOptions(4), aOptions(5), aOptions(6), aOptions(7), aOptions(8), aOptions(9), aOptions(10), aOptions(11), aOptions(12), aOptions(13), aOptions(14), aOptions(15), aOptions(16))
 
-        ApplicationState.PageSize += 1
-        ApplicationState.GroupsTable.Rows.Add(ApplicationState.PageSize, ApplicationState.CurrentUser, "SummaryInfo", "", "", sOptions, lerr)
+        ApplicationState.LogEntryCount += 1
+        ApplicationState.ResultsTable.Rows.Add(ApplicationState.LogEntryCount, ApplicationState.RegExLibraryPath, "SummaryInfo", "", "", sOptions, lerr)
 
         'Logging search skip criteria for later review
-        ApplicationState.PageSize += 1
-        ApplicationState.GroupsTable.Rows.Add(ApplicationState.PageSize, ApplicationState.CurrentUser, "SummaryInfo", "", "", ApplicationState.ErrorDetails, lerr)
+        ApplicationState.LogEntryCount += 1
+        ApplicationState.ResultsTable.Rows.Add(ApplicationState.LogEntryCount, ApplicationState.RegExLibraryPath, "SummaryInfo", "", "", ApplicationState.ErrorDetails, lerr)
 
     End Sub
 
@@ -1340,7 +1338,7 @@ nxn:
             sMatchedText = "<Cell Formula Match>"
             sLastTextLine = String.Format("'{0}{1}{2}", "<???>", sMatchedText, Nothing)
 
-            If ApplicationState.IsProcessingBatch Then
+            If ApplicationState.OneFormulaMatchPerWorksheet Then
                 lReportTenthProgress = 10
             Else
                 lReportTenthProgress = 100
@@ -1360,16 +1358,16 @@ nxn:
                 End Try
                 If rngFormulas IsNot Nothing Then
                     For Each oCell In rngFormulas
-                        ApplicationState.StartTicks += 1
-                        ' Checks the stop flag every 10 cells with IsProcessingBatch, otherwise
+                        ApplicationState.CellsVisited += 1
+                        ' Checks the stop flag every 10 cells with OneFormulaMatchPerWorksheet, otherwise
                         ' every 100.
-                        If ApplicationState.StartTicks Mod lReportTenthProgress = 0 AndAlso ApplicationState.IsLicenseChecked Then
+                        If ApplicationState.CellsVisited Mod lReportTenthProgress = 0 AndAlso ApplicationState.IsStopRequested Then
                             'exit from the thread
                             Exit Sub
                         End If
                         If CBool(oCell.HasFormula) Then
                             sFormula = oCell.Formula.ToString
-                            For Each drPattern In ApplicationState.SearchResultsTable.Rows
+                            For Each drPattern In ApplicationState.PatternsTable.Rows
                                 sRegExPattern = CStr(drPattern.Item("RegExPattern"))
                                 sRegExDescription = CStr(drPattern.Item("RegExDescription"))
                                 bMatched = Regex.IsMatch(sFormula, sRegExPattern, RegexOptions.IgnoreCase)
@@ -1377,13 +1375,13 @@ nxn:
                                     sMatchedPattern = sRegExDescription & "/" & sRegExPattern
                                     sMatchedValue = sFormula.Trim
                                     sFoundInCell = oCell.Address
-                                    ApplicationState.PageSize += 1
-                                    ApplicationState.GroupsTable.Rows.Add(ApplicationState.PageSize, pWorkbook.FullName, sWorksheetName, sFoundInCell, sRegExDescription & ": " & sRegExPattern, sMatchedValue, lerr)
-                                    ApplicationState.ResultCount += 1
-                                    ' IsProcessingBatch off leaves only the pattern loop and goes
+                                    ApplicationState.LogEntryCount += 1
+                                    ApplicationState.ResultsTable.Rows.Add(ApplicationState.LogEntryCount, pWorkbook.FullName, sWorksheetName, sFoundInCell, sRegExDescription & ": " & sRegExPattern, sMatchedValue, lerr)
+                                    ApplicationState.RegExMatchCount += 1
+                                    ' OneFormulaMatchPerWorksheet off leaves only the pattern loop and goes
                                     ' on to the next formula cell. With it on, GoTo nxt ends the
                                     ' worksheet after its first match.
-                                    If ApplicationState.IsProcessingBatch = False Then
+                                    If ApplicationState.OneFormulaMatchPerWorksheet = False Then
                                         Exit For
                                     Else
                                         GoTo nxt
@@ -1398,8 +1396,8 @@ nxt:
             Return
         Catch oError As Exception
             lerr = "Match Cell Formulas Failed"
-            ApplicationState.PageSize += 1
-            ApplicationState.GroupsTable.Rows.Add(ApplicationState.PageSize, pWorkbook.FullName, sWorksheetName, "<Failed!>", "<Failed!>", "<Failed!>", lerr)
+            ApplicationState.LogEntryCount += 1
+            ApplicationState.ResultsTable.Rows.Add(ApplicationState.LogEntryCount, pWorkbook.FullName, sWorksheetName, "<Failed!>", "<Failed!>", "<Failed!>", lerr)
             Return
         Finally
             ReleaseComObject(oCell)
@@ -1414,7 +1412,7 @@ nxt:
 #Region "Link Matching"
 
     ''' <summary>
-    ''' Only Excel-type links are read. With IsResultsVisible, only the first matching pattern per
+    ''' Only Excel-type links are read. With SearchWorkbookLinks, only the first matching pattern per
     ''' link logs a row; otherwise each link is listed.
     ''' </summary>
     Private Sub ReviewWorkbookLinks(ByRef pWorkbook As Excel.Workbook)
@@ -1441,8 +1439,8 @@ nxt:
                 ' The returned array is 1-based, so counting starts at 1.
                 For iCounter = 1 To UBound(aLinks, 1)
                     sLink = CStr(aLinks(iCounter))
-                    If ApplicationState.IsResultsVisible Then
-                        For Each drPattern In ApplicationState.SearchResultsTable.Rows
+                    If ApplicationState.SearchWorkbookLinks Then
+                        For Each drPattern In ApplicationState.PatternsTable.Rows
                             sRegExPattern = CStr(drPattern.Item("RegExPattern"))
                             sRegExDescription = CStr(drPattern.Item("RegExDescription"))
                             bMatched = Regex.IsMatch(sLink, sRegExPattern, RegexOptions.IgnoreCase)
@@ -1450,9 +1448,9 @@ nxt:
                                 lerr = "Link Match"
                                 sMatchedText = "<Link Match>"
                                 sLastTextLine = String.Format("'{0}{1}{2}", "<???>", sMatchedText, Nothing)
-                                ApplicationState.PageSize += 1
-                                ApplicationState.GroupsTable.Rows.Add(ApplicationState.PageSize, pWorkbook.FullName, "N/A", "N/A", sRegExPattern, sLink, lerr)
-                                ApplicationState.ResultCount += 1
+                                ApplicationState.LogEntryCount += 1
+                                ApplicationState.ResultsTable.Rows.Add(ApplicationState.LogEntryCount, pWorkbook.FullName, "N/A", "N/A", sRegExPattern, sLink, lerr)
+                                ApplicationState.RegExMatchCount += 1
                                 GoTo nxt
                             End If
                         Next
@@ -1461,17 +1459,17 @@ nxt:
                         lerr = "Link List"
                         sMatchedText = "<Link List>"
                         sLastTextLine = String.Format("'{0}{1}{2}", "<???>", sMatchedText, Nothing)
-                        ApplicationState.PageSize += 1
-                        ApplicationState.GroupsTable.Rows.Add(ApplicationState.PageSize, pWorkbook.FullName, "N/A", "N/A", "<List All>", sLink, lerr)
+                        ApplicationState.LogEntryCount += 1
+                        ApplicationState.ResultsTable.Rows.Add(ApplicationState.LogEntryCount, pWorkbook.FullName, "N/A", "N/A", "<List All>", sLink, lerr)
                     End If
                 Next
             End If
             Return
         Catch oError As Exception
-            ApplicationState.MaxRows += 1
+            ApplicationState.WorksheetQueryFailures += 1
             lerr = "Link Access Failed"
-            ApplicationState.PageSize += 1
-            ApplicationState.GroupsTable.Rows.Add(ApplicationState.PageSize, pWorkbook.FullName, "N/A", "<Failed!>", "<Failed!>", oError.Message, lerr)
+            ApplicationState.LogEntryCount += 1
+            ApplicationState.ResultsTable.Rows.Add(ApplicationState.LogEntryCount, pWorkbook.FullName, "N/A", "<Failed!>", "<Failed!>", oError.Message, lerr)
             Return
         Finally
             ReleaseComObject(oWorksheet)
@@ -1537,8 +1535,8 @@ nxt:
 
 #Region "Uses the service..."
     ''' <summary>
-    ''' Runs only when IsCancelRequested is set. It reads the runtime executable path from a text
-    ''' file in ApplicationFolder and opens the database at CurrentUser in runtime mode.
+    ''' Runs only when RegExLibraryExists is set. It reads the runtime executable path from a text
+    ''' file in ApplicationFolder and opens the database at RegExLibraryPath in runtime mode.
     ''' </summary>
     Public Sub RunAccessRuntimeFromConfig()
 
@@ -1559,7 +1557,7 @@ nxt:
         Dim sSys32AppendExe As String = Nothing
         Dim sSysMsg As String
 
-        If ApplicationState.IsCancelRequested Then
+        If ApplicationState.RegExLibraryExists Then
 
             sAccessRuntimeLauncher = "EFTAccessRuntimeLocation.txt"
 
@@ -1591,7 +1589,7 @@ nxt:
 
             sExeUtil = sAccessExePath.Trim
             ' Quoting keeps a database path with spaces as a single argument.
-            sExeArgs = "/runtime " & Chr(34) & ApplicationState.CurrentUser & Chr(34)
+            sExeArgs = "/runtime " & Chr(34) & ApplicationState.RegExLibraryPath & Chr(34)
             oStart = New Process
             oStart.StartInfo.FileName = sExeUtil
             oStart.StartInfo.WindowStyle = ProcessWindowStyle.Normal
@@ -1625,7 +1623,7 @@ nxt:
     End Sub
 
     ''' <summary>
-    ''' Runs only when IsCancelRequested is set. It launches the fixed runtime executable with a
+    ''' Runs only when RegExLibraryExists is set. It launches the fixed runtime executable with a
     ''' named profile and the install folder's workgroup file, then waits for it to exit.
     ''' </summary>
     Public Sub LaunchRuntimeWithProfile()
@@ -1655,7 +1653,7 @@ nxt:
         Dim sWorkbookDirectory As String
         Dim sSysMsg As String
 
-        If ApplicationState.IsCancelRequested Then
+        If ApplicationState.RegExLibraryExists Then
 
             'location of Access Runtime:
             sDefaultAccessExePath = "C:\Program Files\Common Files\Sagekey Software\StartAccess3_2007.exe"
@@ -1692,7 +1690,7 @@ nxt:
             End If
 
             'copy the license to the directory of the database file
-            oVBFS_FileSystemInfo = My.Computer.FileSystem.GetFileInfo(ApplicationState.CurrentUser)
+            oVBFS_FileSystemInfo = My.Computer.FileSystem.GetFileInfo(ApplicationState.RegExLibraryPath)
             sWorkbookDirectory = oVBFS_FileSystemInfo.DirectoryName
             sRegExLicenseTarget = sWorkbookDirectory & "\" & "RegExLibrary.lic"
             ' The license file is copied beside the database only when absent; an existing copy is
@@ -1704,7 +1702,7 @@ nxt:
             'Create the parameters needed by the program
             'Both /wrkgrp and /U options can accept either UNC or mapped-drive notation for the network location
             sExeArgs = "/runtime /profile '{0}' /wrkgrp '{1}\System.mdw' '{2}'"
-            sExeArgs = String.Format(sExeArgs, "EFTAccessRuntimeWSE", sSageKeyInstallPath, ApplicationState.CurrentUser)
+            sExeArgs = String.Format(sExeArgs, "EFTAccessRuntimeWSE", sSageKeyInstallPath, ApplicationState.RegExLibraryPath)
             ' Single quotes become double quotes after formatting, so each path stays one
             ' argument. An apostrophe inside either path is turned into a double quote as well.
             sExeArgs = sExeArgs.Replace("'"c, """"c)

@@ -87,55 +87,55 @@ Module ApplicationState
   Friend LicenseChecker As DeployLXLicenseCheck
   Friend AutomationController As clsLibraryEFT.AutomationControl
   Friend WorkspacePath As String
-  Friend IsLicenseChecked As Boolean
+  Friend IsStopRequested As Boolean
   Friend IsUpdateRequired As Boolean
   Friend LastErrorMessage As String
   Friend SettingsFilePath As String
-  Friend IsDebugMode As Boolean
-  Friend IsRegistered As Boolean
-  Friend IsSearchRunning As Boolean
-  Friend IsExportEnabled As Boolean
-  Friend IsDataLoaded As Boolean
-  Friend IsFilterApplied As Boolean
-  Friend IsSearchCancelled As Boolean
-  Friend IsConnected As Boolean
-  Friend IsSaveRequired As Boolean
-  Friend IsTrialCopy As Boolean
-  Friend IsProcessingBatch As Boolean
-  Friend IsGroupSelected As Boolean
-  Friend IsResultsVisible As Boolean
-  Friend IsWebsiteReachable As Boolean
-  Friend IsSortAscending As Boolean
-  Friend IsAutoRefresh As Boolean
-  Friend IsSingleUser As Boolean
-  Friend IsLogEnabled As Boolean
-  Friend IsFirstRun As Boolean
+  Friend UseAdHocPattern As Boolean
+  Friend ListSheetQueries As Boolean
+  Friend SearchSheetQueries As Boolean
+  Friend ListVbaReferences As Boolean
+  Friend SearchVbaReferences As Boolean
+  Friend ListPivotSources As Boolean
+  Friend SearchPivotSources As Boolean
+  Friend SearchCellContents As Boolean
+  Friend OneCellMatchPerWorksheet As Boolean
+  Friend SearchCellFormulas As Boolean
+  Friend OneFormulaMatchPerWorksheet As Boolean
+  Friend ListWorkbookLinks As Boolean
+  Friend SearchWorkbookLinks As Boolean
+  Friend ListRegExLibrary As Boolean
+  Friend SearchVbaComments As Boolean
+  Friend SearchVbaCode As Boolean
+  Friend SearchSheetNames As Boolean
+  Friend SkipClassModules As Boolean
+  Friend ClearLogBeforeRun As Boolean
   Friend ConnectionString As String
-  Friend SearchResultsTable As System.Data.DataTable
-  Friend GroupsTable As System.Data.DataTable
-  Friend CurrentUser As String
-  Friend IsCancelRequested As Boolean
+  Friend PatternsTable As System.Data.DataTable
+  Friend ResultsTable As System.Data.DataTable
+  Friend RegExLibraryPath As String
+  Friend RegExLibraryExists As Boolean
   Friend ElapsedTicks As Long
   Friend SearchText As String
-  Friend SelectedGroup As String
-  Friend SelectedFileName As String
-  Friend DefaultGroupName As String
+  Friend ReviewStage As String
+  Friend RegExLibraryFolder As String
+  Friend RootFolderOrFile As String
   Friend ErrorDetails As String
-  Friend PageSize As Integer
-  Friend PageNumber As Integer
-  Friend ResultCount As Integer
-  Friend TotalPages As Integer
-  Friend RowsProcessed As Integer
-  Friend MaxRows As Integer
-  Friend StartTicks As Long
-  Friend EndTicks As Long
-  Friend RetryCount As Integer
-  Friend TimeoutSeconds As Integer
+  Friend LogEntryCount As Integer
+  Friend VbaLockedFailures As Integer
+  Friend RegExMatchCount As Integer
+  Friend OpenFailures As Integer
+  Friend WorkbooksReviewed As Integer
+  Friend WorksheetQueryFailures As Integer
+  Friend CellsVisited As Long
+  Friend ElapsedSeconds As Long
+  Friend OtherFailures As Integer
+  Friend WorkbookLockedFailures As Integer
   Friend StartTime As DateTime
   Friend EndTime As DateTime
   Friend ApplicationFolder As String
   Friend SearchResultsView As System.Data.DataView
-  Friend IsLicensedMachine As Boolean
-  Friend IsWebResponseDisabled As Boolean
+  Friend IsOffice2003Present As Boolean
+  Friend IsOffice2007Present As Boolean
   Friend PendingMessage As String = ""
 End Module

@@ -78,7 +78,7 @@ Partial Public Class frmMain
     Private Sub StartProcessingButton_Click(sender As Object, e As EventArgs) Handles StartProcessingButton.Click
         Dim o As New clsLibraryEFT.Utilities
         Try
-            If ApplicationState.IsCancelRequested Then
+            If ApplicationState.RegExLibraryExists Then
                 Call ResetGridLayout("")
                 Call ToggleGUI(True)
                 Me.Cursor = Cursors.WaitCursor
@@ -182,39 +182,39 @@ Partial Public Class frmMain
 #Region "Match Settings Events"
 
     Private Sub MatchCellTextCheckBox_CheckedChanged(sender As Object, e As EventArgs) Handles MatchCellTextCheckBox.CheckedChanged
-        ApplicationState.IsConnected = MatchCellTextCheckBox.Checked
+        ApplicationState.SearchCellContents = MatchCellTextCheckBox.Checked
         ' Unchecking cell matching also clears the one-entry option, because that option depends
         ' on cell matching.
         If MatchCellTextCheckBox.Checked = False Then
             OneEntryOnCellMatchCheckBox.Checked = False
-            ApplicationState.IsSaveRequired = False
+            ApplicationState.OneCellMatchPerWorksheet = False
         End If
     End Sub
 
     Private Sub OneEntryOnCellMatchCheckBox_CheckedChanged(sender As Object, e As EventArgs) Handles OneEntryOnCellMatchCheckBox.CheckedChanged
-        ApplicationState.IsSaveRequired = OneEntryOnCellMatchCheckBox.Checked
+        ApplicationState.OneCellMatchPerWorksheet = OneEntryOnCellMatchCheckBox.Checked
         ' Checking the one-entry option turns cell matching on as well, so the two boxes never end
         ' up in the dependent-only state.
-        If ApplicationState.IsSaveRequired = True Then
+        If ApplicationState.OneCellMatchPerWorksheet = True Then
             MatchCellTextCheckBox.Checked = True
-            ApplicationState.IsConnected = True
+            ApplicationState.SearchCellContents = True
         End If
     End Sub
 
     Private Sub MatchCommentsCheckBox_CheckedChanged(sender As Object, e As EventArgs) Handles MatchCommentsCheckBox.CheckedChanged
-        ApplicationState.IsSortAscending = MatchCommentsCheckBox.Checked
+        ApplicationState.SearchVbaComments = MatchCommentsCheckBox.Checked
     End Sub
 
     Private Sub MatchSheetNamesCheckBox_CheckedChanged(sender As Object, e As EventArgs) Handles MatchSheetNamesCheckBox.CheckedChanged
-        ApplicationState.IsSingleUser = MatchSheetNamesCheckBox.Checked
+        ApplicationState.SearchSheetNames = MatchSheetNamesCheckBox.Checked
     End Sub
 
     Private Sub MatchVbaCodeCheckBox_CheckedChanged(sender As Object, e As EventArgs) Handles MatchVbaCodeCheckBox.CheckedChanged
-        ApplicationState.IsAutoRefresh = MatchVbaCodeCheckBox.Checked
+        ApplicationState.SearchVbaCode = MatchVbaCodeCheckBox.Checked
     End Sub
 
     Private Sub ListRegExLibraryCheckBox_CheckedChanged(sender As Object, e As EventArgs) Handles ListRegExLibraryCheckBox.CheckedChanged
-        ApplicationState.IsWebsiteReachable = ListRegExLibraryCheckBox.Checked
+        ApplicationState.ListRegExLibrary = ListRegExLibraryCheckBox.Checked
     End Sub
 
     Private Sub SavePatternButton_Click(sender As Object, e As EventArgs) Handles SavePatternButton.Click
@@ -226,11 +226,11 @@ Partial Public Class frmMain
 #Region "CheckedEnded - Class Modules"
 
     Private Sub SkipClassesCheckBox_CheckedChanged(sender As Object, e As EventArgs) Handles SkipClassesCheckBox.CheckedChanged
-        ApplicationState.IsLogEnabled = SkipClassesCheckBox.Checked
+        ApplicationState.SkipClassModules = SkipClassesCheckBox.Checked
     End Sub
 
     Private Sub ClearLogCheckBox_CheckedChanged(sender As Object, e As EventArgs) Handles ClearLogCheckBox.CheckedChanged
-        ApplicationState.IsFirstRun = ClearLogCheckBox.Checked
+        ApplicationState.ClearLogBeforeRun = ClearLogCheckBox.Checked
     End Sub
 
     Private Sub QuitToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles QuitToolStripMenuItem.Click
@@ -349,8 +349,8 @@ cleanup:
 
             ' VB "/" divides as floating point, and assigning to Integer rounds. For example, with
             ' 3 workbooks, 1 done gives 33.33, shown as 33, and 2 done gives 66.67, shown as 67.
-            workerProgress = (ApplicationState.RowsProcessed / iWorkbookCount * 100)
-            ' RowsProcessed is shared state that this loop never resets, so the ratio can pass 1.
+            workerProgress = (ApplicationState.WorkbooksReviewed / iWorkbookCount * 100)
+            ' WorkbooksReviewed is shared state that this loop never resets, so the ratio can pass 1.
             ' The clamp keeps the reported percentage within the ProgressBar's 0 to 100 range.
             If workerProgress > 100 Then
                 workerProgress = 100
@@ -360,9 +360,9 @@ cleanup:
             worker.ReportProgress(workerProgress)
 
             Call WorkbookReviewer.ProcessWorkbookFile(sWorkbookFile, _excelApplication)
-            ApplicationState.RowsProcessed += 1
+            ApplicationState.WorkbooksReviewed += 1
 
-            workerProgress = (ApplicationState.RowsProcessed / iWorkbookCount * 100)
+            workerProgress = (ApplicationState.WorkbooksReviewed / iWorkbookCount * 100)
             If workerProgress > 100 Then
                 workerProgress = 100
             End If
@@ -409,67 +409,67 @@ cleanup:
     End Sub
 
     Private Sub MatchLinksCheckBox_CheckedChanged(sender As Object, e As EventArgs)
-        ApplicationState.IsResultsVisible = MatchLinksCheckBox.Checked
+        ApplicationState.SearchWorkbookLinks = MatchLinksCheckBox.Checked
     End Sub
 
     Private Sub ListLinksCheckBox_CheckedChanged(sender As Object, e As EventArgs)
-        ApplicationState.IsGroupSelected = ListLinksCheckBox.Checked
+        ApplicationState.ListWorkbookLinks = ListLinksCheckBox.Checked
     End Sub
 
     Private Sub MatchReferencesCheckBox_CheckedChanged(sender As Object, e As EventArgs)
-        ApplicationState.IsDataLoaded = MatchReferencesCheckBox.Checked
+        ApplicationState.SearchVbaReferences = MatchReferencesCheckBox.Checked
     End Sub
 
     Private Sub ListVbaReferencesCheckBox_CheckedChanged(sender As Object, e As EventArgs)
-        ApplicationState.IsExportEnabled = ListVbaReferencesCheckBox.Checked
+        ApplicationState.ListVbaReferences = ListVbaReferencesCheckBox.Checked
     End Sub
 
     Private Sub MatchPivotSourcesCheckBox_CheckedChanged(sender As Object, e As EventArgs)
-        ApplicationState.IsSearchCancelled = MatchPivotSourcesCheckBox.Checked
+        ApplicationState.SearchPivotSources = MatchPivotSourcesCheckBox.Checked
     End Sub
 
     Private Sub ListPivotSourcesCheckBox_CheckedChanged(sender As Object, e As EventArgs)
-        ApplicationState.IsFilterApplied = ListPivotSourcesCheckBox.Checked
+        ApplicationState.ListPivotSources = ListPivotSourcesCheckBox.Checked
     End Sub
 
     Private Sub MatchQueriesCheckBox_CheckedChanged(sender As Object, e As EventArgs)
-        ApplicationState.IsSearchRunning = MatchQueriesCheckBox.Checked
+        ApplicationState.SearchSheetQueries = MatchQueriesCheckBox.Checked
     End Sub
 
     Private Sub ListQueriesCheckBox_CheckedChanged(sender As Object, e As EventArgs)
-        ApplicationState.IsRegistered = ListQueriesCheckBox.Checked
+        ApplicationState.ListSheetQueries = ListQueriesCheckBox.Checked
     End Sub
 
     Private Sub MatchFormulaTextCheckBox_CheckedChanged(sender As Object, e As EventArgs)
-        ApplicationState.IsTrialCopy = MatchFormulaTextCheckBox.Checked
+        ApplicationState.SearchCellFormulas = MatchFormulaTextCheckBox.Checked
         ' Unchecking formula matching also clears the one-entry option that depends on it.
         If MatchFormulaTextCheckBox.Checked = False Then
             OneEntryOnFormulaMatchCheckBox.Checked = False
-            ApplicationState.IsProcessingBatch = False
+            ApplicationState.OneFormulaMatchPerWorksheet = False
         End If
     End Sub
 
     Private Sub OneEntryOnFormulaMatchCheckBox_CheckedChanged(sender As Object, e As EventArgs)
-        ApplicationState.IsProcessingBatch = OneEntryOnFormulaMatchCheckBox.Checked
+        ApplicationState.OneFormulaMatchPerWorksheet = OneEntryOnFormulaMatchCheckBox.Checked
         ' Checking the one-entry option turns formula matching on as well.
-        If ApplicationState.IsProcessingBatch = True Then
+        If ApplicationState.OneFormulaMatchPerWorksheet = True Then
             MatchFormulaTextCheckBox.Checked = True
-            ApplicationState.IsTrialCopy = True
+            ApplicationState.SearchCellFormulas = True
         End If
     End Sub
 
     Private Sub FindRootFolderButton_Click(sender As Object, e As EventArgs)
         If FolderBrowserDialog1.ShowDialog(Me) = DialogResult.OK Then
-            ApplicationState.DefaultGroupName = FolderBrowserDialog1.SelectedPath
-            CurrentTargetTextBox.Text = ApplicationState.DefaultGroupName
+            ApplicationState.RootFolderOrFile = FolderBrowserDialog1.SelectedPath
+            CurrentTargetTextBox.Text = ApplicationState.RootFolderOrFile
         End If
     End Sub
 
     Private Sub FindFileButton_Click(sender As Object, e As EventArgs)
         OpenFileDialog1.Filter = "Excel Workbooks|*.xls;*.xlsx;*.xlsm"
         If OpenFileDialog1.ShowDialog(Me) = DialogResult.OK Then
-            ApplicationState.DefaultGroupName = OpenFileDialog1.FileName
-            CurrentTargetTextBox.Text = ApplicationState.DefaultGroupName
+            ApplicationState.RootFolderOrFile = OpenFileDialog1.FileName
+            CurrentTargetTextBox.Text = ApplicationState.RootFolderOrFile
         End If
     End Sub
 
@@ -490,7 +490,7 @@ cleanup:
     ''' The scans read the stop flag; the worker ends after the current workbook.
     ''' </summary>
     Private Sub CancelButton_Click(sender As Object, e As EventArgs)
-        ApplicationState.IsLicenseChecked = True
+        ApplicationState.IsStopRequested = True
         BackgroundWorker1.CancelAsync()
     End Sub
 
@@ -539,29 +539,29 @@ cleanup:
         Dim o As New clsLibraryEFT.Utilities
         Dim sMsg As String = ""
 
-        ApplicationState.IsLicenseChecked = False
-        ApplicationState.PageSize = 0
-        ApplicationState.ResultCount = 0
-        ApplicationState.RowsProcessed = 0
-        ApplicationState.EndTicks = 0
-        ApplicationState.PageNumber = 0
-        ApplicationState.TimeoutSeconds = 0
-        ApplicationState.TotalPages = 0
-        ApplicationState.MaxRows = 0
-        ApplicationState.RetryCount = 0
-        ApplicationState.StartTicks = 0
+        ApplicationState.IsStopRequested = False
+        ApplicationState.LogEntryCount = 0
+        ApplicationState.RegExMatchCount = 0
+        ApplicationState.WorkbooksReviewed = 0
+        ApplicationState.ElapsedSeconds = 0
+        ApplicationState.VbaLockedFailures = 0
+        ApplicationState.WorkbookLockedFailures = 0
+        ApplicationState.OpenFailures = 0
+        ApplicationState.WorksheetQueryFailures = 0
+        ApplicationState.OtherFailures = 0
+        ApplicationState.CellsVisited = 0
         ApplicationState.ErrorDetails = ""
-        ApplicationState.IsDebugMode = AdHocPatternRadioButton.Checked
+        ApplicationState.UseAdHocPattern = AdHocPatternRadioButton.Checked
         ProgressBar1.Value = 0
         _startTime = Now
         Call WorkbookReviewer.InitializeResultsTable()
-        BindingSource1.DataSource = ApplicationState.GroupsTable
+        BindingSource1.DataSource = ApplicationState.ResultsTable
 
-        If ApplicationState.IsWebsiteReachable Then
+        If ApplicationState.ListRegExLibrary Then
             Call WorkbookReviewer.LoadRegExPatterns()
         End If
-        ApplicationState.SearchResultsTable = RunPatterns()
-        If ApplicationState.SearchResultsTable.Rows.Count = 0 Then
+        ApplicationState.PatternsTable = RunPatterns()
+        If ApplicationState.PatternsTable.Rows.Count = 0 Then
             sMsg = "No RegEx pattern selected!"
         Else
             sMsg = WorkbookReviewer.CollectInvalidPatterns()
@@ -570,12 +570,12 @@ cleanup:
 
         _workbookPaths = New Collections.ObjectModel.Collection(Of String)
         If sMsg.Length = 0 Then
-            If IO.Directory.Exists(ApplicationState.DefaultGroupName) Then
-                For Each sFile As String In IO.Directory.GetFiles(ApplicationState.DefaultGroupName, "*.xl*", IO.SearchOption.AllDirectories)
+            If IO.Directory.Exists(ApplicationState.RootFolderOrFile) Then
+                For Each sFile As String In IO.Directory.GetFiles(ApplicationState.RootFolderOrFile, "*.xl*", IO.SearchOption.AllDirectories)
                     If {".xls", ".xlsx", ".xlsm"}.Contains(IO.Path.GetExtension(sFile).ToLower) Then _workbookPaths.Add(sFile)
                 Next
-            ElseIf IO.File.Exists(ApplicationState.DefaultGroupName) Then
-                _workbookPaths.Add(ApplicationState.DefaultGroupName)
+            ElseIf IO.File.Exists(ApplicationState.RootFolderOrFile) Then
+                _workbookPaths.Add(ApplicationState.RootFolderOrFile)
             Else
                 sMsg = "Choose a Root Folder or File to search!"
             End If
@@ -587,7 +587,7 @@ cleanup:
             Exit Sub
         End If
 
-        If ApplicationState.IsFirstRun Then
+        If ApplicationState.ClearLogBeforeRun Then
             Call WorkbookReviewer.ClearRegExMatchLog()
         End If
 
@@ -614,7 +614,7 @@ cleanup:
     ''' </summary>
     Private Function RunPatterns() As DataTable
         Dim dtPatterns As DataTable
-        If ApplicationState.IsDebugMode Then
+        If ApplicationState.UseAdHocPattern Then
             dtPatterns = New DataTable
             dtPatterns.Columns.Add("RegExPattern")
             dtPatterns.Columns.Add("RegExDescription")
@@ -643,25 +643,25 @@ cleanup:
         WorkbookReviewer.ReleaseComObject(_excelApplication)
         _excelApplication = Nothing
 
-        ApplicationState.EndTicks = CLng((Now - _startTime).TotalSeconds)
+        ApplicationState.ElapsedSeconds = CLng((Now - _startTime).TotalSeconds)
         Dim sNote As String = ""
         If e.Error IsNot Nothing Then
             sNote = e.Error.Message
-        ElseIf ApplicationState.IsLicenseChecked Then
+        ElseIf ApplicationState.IsStopRequested Then
             sNote = "Search stopped before all workbooks were reviewed."
         End If
         ApplicationState.ErrorDetails = sNote
         Call WorkbookReviewer.LogSummaryInfo()
         Call WorkbookReviewer.SaveRegExMatchLog()
 
-        _workbooksProcessed = ApplicationState.RowsProcessed
-        _logEntryCount = ApplicationState.PageSize
-        BindingSource1.DataSource = ApplicationState.GroupsTable
+        _workbooksProcessed = ApplicationState.WorkbooksReviewed
+        _logEntryCount = ApplicationState.LogEntryCount
+        BindingSource1.DataSource = ApplicationState.ResultsTable
         WorkbookCountTextBox.Text = _workbooksProcessed.ToString
         NoteCountTextBox.Text = _logEntryCount.ToString
-        TextBox1.Text = String.Format(SummaryFormat, _workbooksProcessed, ApplicationState.EndTicks, _logEntryCount, _
-                                      ApplicationState.ResultCount, ApplicationState.PageNumber, ApplicationState.TotalPages, _
-                                      ApplicationState.MaxRows, ApplicationState.TimeoutSeconds, ApplicationState.RetryCount, sNote)
+        TextBox1.Text = String.Format(SummaryFormat, _workbooksProcessed, ApplicationState.ElapsedSeconds, _logEntryCount, _
+                                      ApplicationState.RegExMatchCount, ApplicationState.VbaLockedFailures, ApplicationState.OpenFailures, _
+                                      ApplicationState.WorksheetQueryFailures, ApplicationState.WorkbookLockedFailures, ApplicationState.OtherFailures, sNote)
         RunningStatusTextBox.Text = "Done"
         TabControl.SelectedTab = TabPage2
         Call ToggleGUI(False)
@@ -676,9 +676,9 @@ cleanup:
     End Sub
 
     Private Sub SetRegExLibrary(ByVal sLibrary As String)
-        ApplicationState.CurrentUser = sLibrary
-        ApplicationState.SelectedFileName = IO.Path.GetDirectoryName(sLibrary.Replace("\", IO.Path.DirectorySeparatorChar))
-        ApplicationState.IsCancelRequested = IO.File.Exists(sLibrary)
+        ApplicationState.RegExLibraryPath = sLibrary
+        ApplicationState.RegExLibraryFolder = IO.Path.GetDirectoryName(sLibrary.Replace("\", IO.Path.DirectorySeparatorChar))
+        ApplicationState.RegExLibraryExists = IO.File.Exists(sLibrary)
         CurrentLibraryTextBox.Text = sLibrary
         Call PopulateRegExBoxes(True)
     End Sub
@@ -691,7 +691,7 @@ cleanup:
         Dim sText As String = RegExPatternsComboBox.Text
         _libraryPatterns.Clear()
         If pbLoadGroups Then RegExGroupsListBox.Items.Clear()
-        If ApplicationState.IsCancelRequested Then
+        If ApplicationState.RegExLibraryExists Then
             Dim dtLibrary As DataTable = WorkbookReviewer.ExecuteAccessQuery("SELECT * FROM qryRegExPatternsWithGroup ORDER BY GroupName, RegExDescription")
             If pbLoadGroups Then RegExGroupsListBox.Items.Add(ApplicationState.AllGroupsLabel)
             For Each drPattern As DataRow In dtLibrary.Rows

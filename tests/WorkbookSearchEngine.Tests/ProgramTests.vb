@@ -60,12 +60,12 @@ Public Class StartupTests
     <Fact>
     Public Sub RegExLibraryReportRunsTheAccessRuntimeNamedInTheLocationFile()
         ApplicationState.ApplicationFolder = _folder
-        ApplicationState.IsCancelRequested = True
-        ApplicationState.CurrentUser = Path.Combine(_folder, "RegExLibrary.mde")
+        ApplicationState.RegExLibraryExists = True
+        ApplicationState.RegExLibraryPath = Path.Combine(_folder, "RegExLibrary.mde")
         Assert.Equal({"Operation Warning: Access Runtime Support Component Missing!"}, AnswerDialogs(AddressOf WorkbookReviewer.RunAccessRuntimeFromConfig))
         File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "EFTAccessRuntimeLocation.txt"), Path.Combine(_folder, "EFTAccessRuntimeLocation.txt"))
         Assert.Empty(AnswerDialogs(AddressOf WorkbookReviewer.RunAccessRuntimeFromConfig))
-        ApplicationState.CurrentUser = Path.Combine(_folder, "Missing.mde")
+        ApplicationState.RegExLibraryPath = Path.Combine(_folder, "Missing.mde")
         Assert.StartsWith("Operation Caused An Error: Problem starting process!", AnswerDialogs(AddressOf WorkbookReviewer.RunAccessRuntimeFromConfig).Single())
     End Sub
 End Class
@@ -78,7 +78,7 @@ Public Class FormTests
         ResetState()
         ApplicationState.ApplicationFolder = _folder
         ApplicationState.LicenseChecker = Nothing
-        ApplicationState.DefaultGroupName = Nothing
+        ApplicationState.RootFolderOrFile = Nothing
         Dim oForm As New frmMain()
         oForm.Show()
         Application.DoEvents()
@@ -109,7 +109,7 @@ Public Class FormTests
         oForm.ClearLogCheckBox.Checked = True
         SearchBooks(oForm)
         Assert.Equal({"One|$A$1|password=1 uid=3", "Two|$B$2|Password = 2"},
-                     ApplicationState.GroupsTable.Select("ReviewType = 'Cell Value Match'", "Module").Select(Function(r) r("Module") & "|" & r("Procedure") & "|" & r("Match")))
+                     ApplicationState.ResultsTable.Select("ReviewType = 'Cell Value Match'", "Module").Select(Function(r) r("Module") & "|" & r("Procedure") & "|" & r("Match")))
         Assert.Equal(5, oForm.DataGridView1.Rows.Count)
         Assert.Contains("Workbooks Processed: 2" & vbNewLine, oForm.TextBox1.Text)
         Assert.Contains("RegEx Matches: 2" & vbNewLine, oForm.TextBox1.Text)
@@ -125,8 +125,8 @@ Public Class FormTests
         oForm.AdHocPatternRadioButton.Checked = True
         oForm.RegExPatternsComboBox.Text = "password"
         SearchBooks(oForm, True)
-        Assert.Equal(1, ApplicationState.RowsProcessed)
-        Assert.Equal(1, ApplicationState.ResultCount)
+        Assert.Equal(1, ApplicationState.WorkbooksReviewed)
+        Assert.Equal(1, ApplicationState.RegExMatchCount)
         Assert.Contains("Search stopped before all workbooks were reviewed.", oForm.TextBox1.Text)
         oForm.Close()
     End Sub
@@ -155,9 +155,9 @@ Public Class FormTests
         File.Copy(Path.Combine(_folder, "RegExLibrary.mde"), sOther)
         Dim oForm As frmMain = OpenForm()
         AnswerDialogs(Sub() oForm.ChangeRegExLibraryButton.PerformClick(), sFileName:=sOther)
-        Assert.Equal(sOther, ApplicationState.CurrentUser)
+        Assert.Equal(sOther, ApplicationState.RegExLibraryPath)
         Assert.Equal(sOther, oForm.CurrentLibraryTextBox.Text)
-        Assert.Equal(Path.GetDirectoryName(sOther), ApplicationState.SelectedFileName)
+        Assert.Equal(Path.GetDirectoryName(sOther), ApplicationState.RegExLibraryFolder)
         Assert.Equal({"<All Groups>", "Connections", "Credentials", "File Paths"}, oForm.RegExGroupsListBox.Items.Cast(Of String))
         oForm.Close()
     End Sub
@@ -206,12 +206,12 @@ Public Class FormTests
     Public Sub FormulaOptionPairKeepsItsDependency()
         Dim oForm As frmMain = OpenForm()
         oForm.OneEntryOnFormulaMatchCheckBox.Checked = True
-        Assert.True(oForm.MatchFormulaTextCheckBox.Checked AndAlso ApplicationState.IsTrialCopy AndAlso ApplicationState.IsProcessingBatch)
+        Assert.True(oForm.MatchFormulaTextCheckBox.Checked AndAlso ApplicationState.SearchCellFormulas AndAlso ApplicationState.OneFormulaMatchPerWorksheet)
         oForm.MatchFormulaTextCheckBox.Checked = False
-        Assert.False(oForm.OneEntryOnFormulaMatchCheckBox.Checked OrElse ApplicationState.IsTrialCopy OrElse ApplicationState.IsProcessingBatch)
+        Assert.False(oForm.OneEntryOnFormulaMatchCheckBox.Checked OrElse ApplicationState.SearchCellFormulas OrElse ApplicationState.OneFormulaMatchPerWorksheet)
         oForm.ListLinksCheckBox.Checked = True
         oForm.MatchPivotSourcesCheckBox.Checked = True
-        Assert.True(ApplicationState.IsGroupSelected AndAlso ApplicationState.IsSearchCancelled)
+        Assert.True(ApplicationState.ListWorkbookLinks AndAlso ApplicationState.SearchPivotSources)
         oForm.Close()
     End Sub
 End Class

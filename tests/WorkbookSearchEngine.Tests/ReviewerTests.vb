@@ -39,12 +39,12 @@ Public Class ReviewTests
     Public Sub LinksAreListedThenMatched()
         Dim sBook As String = MakeLinkedQueryWorkbook(Path.Combine(_folder, "linked.xlsx"))
         ResetState("budget")
-        ApplicationState.IsGroupSelected = True
+        ApplicationState.ListWorkbookLinks = True
         Assert.Equal({sBook & "|N/A|N/A|<List All>|C:\Reports\Budget.xlsx|Link List"}, Review(sBook))
         ResetState("nothing", "budget")
-        ApplicationState.IsResultsVisible = True
+        ApplicationState.SearchWorkbookLinks = True
         Assert.Equal({sBook & "|N/A|N/A|budget|C:\Reports\Budget.xlsx|Link Match"}, Review(sBook))
-        Assert.Equal(1, ApplicationState.ResultCount)
+        Assert.Equal(1, ApplicationState.RegExMatchCount)
         Assert.Empty(Review(CellsWorkbook()).Skip(1))
     End Sub
 
@@ -53,10 +53,10 @@ Public Class ReviewTests
         Dim sBook As String = MakeLinkedQueryWorkbook(Path.Combine(_folder, "query.xlsx"))
         Const sSource As String = "DSN=Sales; UID=report; SELECT * FROM Orders WHERE Region = 'West'"
         ResetState()
-        ApplicationState.IsRegistered = True
+        ApplicationState.ListSheetQueries = True
         Assert.Equal({sBook & "|Data|Orders_Query|<List All>|" & sSource & "|Wks Query List"}, Review(sBook))
         ResetState("region\s*=", "orders")
-        ApplicationState.IsSearchRunning = True
+        ApplicationState.SearchSheetQueries = True
         Assert.Equal({sBook & "|Data|Orders_Query|region\s*=|" & sSource & "|Wks Query Match"}, Review(sBook))
     End Sub
 
@@ -69,10 +69,10 @@ Public Class ReviewTests
                 p.Workbook.Worksheets.Add("Report").PivotTables.Add(p.Workbook.Worksheets("Report").Cells("A1"), oData.Cells("A1:B3"), "SalesPivot")
             End Sub)
         ResetState()
-        ApplicationState.IsFilterApplied = True
+        ApplicationState.ListPivotSources = True
         Assert.Equal({sBook & "|Report|SalesPivot|<List All>|Data!R1C1:R3C2|Pivot Source List"}, Review(sBook))
         ResetState("^Data!")
-        ApplicationState.IsSearchCancelled = True
+        ApplicationState.SearchPivotSources = True
         Assert.Equal({sBook & "|Report|SalesPivot|^Data!|Data!R1C1:R3C2|Pivot Source Match"}, Review(sBook))
     End Sub
 
@@ -80,11 +80,11 @@ Public Class ReviewTests
     Public Sub VbaReferencesAreListedThenMatched()
         Dim sBook As String = VbaWorkbook()
         ResetState()
-        ApplicationState.IsExportEnabled = True
+        ApplicationState.ListVbaReferences = True
         Dim oRows As List(Of String) = Review(sBook)
         Assert.Equal({sBook & "|TestLib|Test Library|<List All>||Ref. List", sBook & "|GoneLib|<Broken!>|<List All>||Ref. List"}, oRows)
         ResetState("^testlib$")
-        ApplicationState.IsDataLoaded = True
+        ApplicationState.SearchVbaReferences = True
         Assert.Equal({sBook & "|TestLib|Test Library|Test ^testlib$: ^testlib$|TestLib|Ref. Match"}, Review(sBook))
     End Sub
 
@@ -92,7 +92,7 @@ Public Class ReviewTests
     Public Sub SheetNamesMatchOncePerSheet()
         Dim sBook As String = CellsWorkbook()
         ResetState("^sum", "a$")
-        ApplicationState.IsSingleUser = True
+        ApplicationState.SearchSheetNames = True
         Assert.Equal({sBook & "|Summary|N/A|Test ^sum: ^sum|N/A|Sheet Name Match", sBook & "|Sumatra|N/A|Test ^sum: ^sum|N/A|Sheet Name Match"}, Review(sBook))
     End Sub
 
@@ -100,28 +100,28 @@ Public Class ReviewTests
     Public Sub CellValuesMatchPerCellOrOncePerWorksheet()
         Dim sBook As String = CellsWorkbook()
         ResetState("password\s*=", "^0\.5$")
-        ApplicationState.IsConnected = True
+        ApplicationState.SearchCellContents = True
         Assert.Equal({sBook & "|Summary|$A$1|Test password\s*=: password\s*=|password = abc|Cell Value Match",
                       sBook & "|Summary|$B$2|Test password\s*=: password\s*=|my password=x|Cell Value Match",
                       sBook & "|Summary|$C$3|Test ^0\.5$: ^0\.5$|0.5|Cell Value Match",
                       sBook & "|Sumatra|$A$1|Test password\s*=: password\s*=|password=1|Cell Value Match"}, Review(sBook))
         ResetState("password\s*=")
-        ApplicationState.IsConnected = True
-        ApplicationState.IsSaveRequired = True
+        ApplicationState.SearchCellContents = True
+        ApplicationState.OneCellMatchPerWorksheet = True
         Assert.Equal({"Summary|$A$1", "Sumatra|$A$1"}, Review(sBook).Select(Function(r) String.Join("|", r.Split("|"c).Skip(1).Take(2))))
-        Assert.Equal(2, ApplicationState.ResultCount)
+        Assert.Equal(2, ApplicationState.RegExMatchCount)
     End Sub
 
     <Fact>
     Public Sub FormulasMatchPerCellOrOncePerWorksheet()
         Dim sBook As String = CellsWorkbook()
         ResetState("^=SUM\(")
-        ApplicationState.IsTrialCopy = True
+        ApplicationState.SearchCellFormulas = True
         Assert.Equal({sBook & "|Summary|$A$4|Test ^=SUM\(: ^=SUM\(|=SUM(C3:C3)|Cell Formula Match",
                       sBook & "|Summary|$B$4|Test ^=SUM\(: ^=SUM\(|=SUM(C3,C3)|Cell Formula Match"}, Review(sBook))
         ResetState("^=SUM\(")
-        ApplicationState.IsTrialCopy = True
-        ApplicationState.IsProcessingBatch = True
+        ApplicationState.SearchCellFormulas = True
+        ApplicationState.OneFormulaMatchPerWorksheet = True
         Assert.Equal(1, Review(sBook).Count)
     End Sub
 
@@ -129,12 +129,12 @@ Public Class ReviewTests
     Public Sub VbaCodeAndCommentsAreSearchedAndClassesSkipped()
         Dim sBook As String = VbaWorkbook()
         ResetState("provider=")
-        ApplicationState.IsAutoRefresh = True
+        ApplicationState.SearchVbaCode = True
         Assert.Equal({sBook & "|Module1|Connect|Test provider=: provider=|cn.Open ""Provider=SQLOLEDB""|RegEx Match",
                       sBook & "|Class1|Conn|Test provider=: provider=|Conn = ""Provider=MSDASQL""|RegEx Match"}, Review(sBook))
         ResetState("provider=")
-        ApplicationState.IsSortAscending = True
-        ApplicationState.IsLogEnabled = True
+        ApplicationState.SearchVbaComments = True
+        ApplicationState.SkipClassModules = True
         Assert.Equal({sBook & "|Module1|Connect|Test provider=: provider=|' Provider=Jet in a comment|RegEx Match"}, Review(sBook))
     End Sub
 
@@ -148,14 +148,14 @@ Public Class ReviewTests
         Dim sBroken As String = Path.Combine(_folder, "broken.xlsx")
         File.WriteAllText(sBroken, "not a workbook")
         ResetState("x")
-        ApplicationState.IsAutoRefresh = True
+        ApplicationState.SearchVbaCode = True
         Review(sLocked)
         Review(sBroken)
         Dim oRows As List(Of String) = Review(VbaWorkbook("pw"))
         Assert.Equal(sLocked & "|<Failed!>|<Failed!>|<Failed!>|<Failed!> - Workbook Requires Password!|Workbook Locked", oRows(0))
         Assert.StartsWith(sBroken & "|<Failed!>|<Failed!>|<Failed!>|<Failed!> - Excel cannot open the file 'broken.xlsx'", oRows(1))
         Assert.EndsWith("|<Failed!>|<Failed!>|<Failed!>|<Failed!> - VBA Code Requires Password!|VBA Locked", oRows(2))
-        Assert.Equal({1, 1, 1, 0}, {ApplicationState.TimeoutSeconds, ApplicationState.TotalPages, ApplicationState.PageNumber, ApplicationState.RetryCount})
+        Assert.Equal({1, 1, 1, 0}, {ApplicationState.WorkbookLockedFailures, ApplicationState.OpenFailures, ApplicationState.VbaLockedFailures, ApplicationState.OtherFailures})
     End Sub
 
     <Fact>
@@ -168,11 +168,11 @@ Public Class ReviewTests
                 Next
             End Sub)
         ResetState("match")
-        ApplicationState.IsConnected = True
-        ApplicationState.IsAutoRefresh = True
-        ApplicationState.IsLicenseChecked = True
+        ApplicationState.SearchCellContents = True
+        ApplicationState.SearchVbaCode = True
+        ApplicationState.IsStopRequested = True
         Assert.Equal(99, Review(sBook).Count)
-        Assert.Equal(100, ApplicationState.StartTicks)
+        Assert.Equal(100, ApplicationState.CellsVisited)
     End Sub
 End Class
 
@@ -182,10 +182,10 @@ Public Class LibraryDatabaseTests
     <Fact>
     Public Sub LoadRegExPatternsListsTheLibrary()
         ResetState()
-        ApplicationState.CurrentUser = Path.Combine(_folder, "RegExLibrary.mde")
+        ApplicationState.RegExLibraryPath = Path.Combine(_folder, "RegExLibrary.mde")
         WorkbookReviewer.LoadRegExPatterns()
-        Assert.Equal(7, ApplicationState.SearchResultsTable.Rows.Count)
-        Dim oRows As List(Of String) = ApplicationState.GroupsTable.Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray.Skip(2))).ToList()
+        Assert.Equal(7, ApplicationState.PatternsTable.Rows.Count)
+        Dim oRows As List(Of String) = ApplicationState.ResultsTable.Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray.Skip(2))).ToList()
         Assert.Equal("ADO object|<NO>|ADODB\.|Database connections and queries|RegEx Library", oRows.First())
         Assert.Contains("Connection string|<YES>|Provider=|Driver=|DSN=|Database connections and queries|RegEx Library", oRows)
     End Sub
@@ -196,17 +196,17 @@ Public Class LibraryDatabaseTests
         Dim sWorkbook As String = Path.Combine(_folder, "it's.xlsx")
         File.WriteAllText(sWorkbook, "")
         ResetState()
-        ApplicationState.SelectedFileName = _folder
+        ApplicationState.RegExLibraryFolder = _folder
         Dim sLong As String = New String("x"c, 254) & "'" & New String("x"c, 45)
-        ApplicationState.GroupsTable.Rows.Add(1, sWorkbook, "Sheet's", "$A$1", "it's", "a   ""quoted""" & vbLf & " value", "Cell Value Match")
-        ApplicationState.GroupsTable.Rows.Add(2, "/no/such.xlsx", "  ", Nothing, "p", sLong, "Cell Value Match")
+        ApplicationState.ResultsTable.Rows.Add(1, sWorkbook, "Sheet's", "$A$1", "it's", "a   ""quoted""" & vbLf & " value", "Cell Value Match")
+        ApplicationState.ResultsTable.Rows.Add(2, "/no/such.xlsx", "  ", Nothing, "p", sLong, "Cell Value Match")
         WorkbookReviewer.SaveRegExMatchLog()
         Assert.Equal({_folder & "|it's.xlsx|Sheet's|$A$1|it's|a quoted value||Cell Value Match",
                       "N/A|N/A|||p|" & sLong.Substring(0, 255) & "|" & sLong & "|Cell Value Match"},
                      QueryColumn(sLibrary, "SELECT Path || '|' || Workbook || '|' || Module || '|' || [Procedure] || '|' || Pattern || '|' || [Match] || '|' || MatchLong || '|' || ReviewType FROM tblRegExMatchLog"))
         WorkbookReviewer.ClearRegExMatchLog()
         Assert.Empty(QueryColumn(sLibrary, "SELECT * FROM tblRegExMatchLog"))
-        ApplicationState.SelectedFileName = "/no/such/folder"
+        ApplicationState.RegExLibraryFolder = "/no/such/folder"
         Assert.Equal("Missing control database: '/no/such/folder\RegExLibrary.mde'!",
                      Assert.Throws(Of Exception)(Sub() WorkbookReviewer.ClearRegExMatchLog()).Message)
     End Sub

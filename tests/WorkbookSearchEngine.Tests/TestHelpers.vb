@@ -40,18 +40,18 @@ Friend Module TestHelpers
             If oField.FieldType Is GetType(Long) Then oField.SetValue(Nothing, 0L)
         Next
         WorkbookReviewer.InitializeResultsTable()
-        ApplicationState.SearchResultsTable = New DataTable
-        ApplicationState.SearchResultsTable.Columns.Add("RegExPattern")
-        ApplicationState.SearchResultsTable.Columns.Add("RegExDescription")
+        ApplicationState.PatternsTable = New DataTable
+        ApplicationState.PatternsTable.Columns.Add("RegExPattern")
+        ApplicationState.PatternsTable.Columns.Add("RegExDescription")
         For Each sPattern As String In aPatterns
-            ApplicationState.SearchResultsTable.Rows.Add(sPattern, "Test " & sPattern)
+            ApplicationState.PatternsTable.Rows.Add(sPattern, "Test " & sPattern)
         Next
     End Sub
 
     ''' <summary>Reviews the workbook with a new Excel and returns the results rows as Workbook|Module|Procedure|Pattern|Match|ReviewType.</summary>
     Friend Function Review(ByVal sWorkbook As String) As List(Of String)
         WorkbookReviewer.ProcessWorkbookFile(sWorkbook, New Microsoft.Office.Interop.Excel.Application)
-        Return ApplicationState.GroupsTable.Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray.Skip(1))).ToList()
+        Return ApplicationState.ResultsTable.Rows.Cast(Of DataRow).Select(Function(r) String.Join("|", r.ItemArray.Skip(1))).ToList()
     End Function
 
     Friend Function MakeWorkbook(ByVal sPath As String, ByVal build As Action(Of ExcelPackage)) As String
