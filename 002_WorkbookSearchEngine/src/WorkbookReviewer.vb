@@ -609,7 +609,7 @@ nxt:
             '  File path
             '  File name
             Dim sDatabasePath As String = ApplicationState.RegExLibraryFolder
-            sDatabaseFileName = "RegExLibrary.mde"
+            sDatabaseFileName = ApplicationState.RegExLibraryFileName
             sConfidentialDatabase = sDatabasePath & "\" & sDatabaseFileName
             If File.Exists(sConfidentialDatabase) = False Then
                 Throw New Exception("Missing control database: '" & sConfidentialDatabase & "'!")
@@ -674,7 +674,7 @@ nxt:
             '  File path
             '  File name
             sDatabasePath = ApplicationState.RegExLibraryFolder
-            sDatabaseFileName = "RegExLibrary.mde"
+            sDatabaseFileName = ApplicationState.RegExLibraryFileName
             sConfidentialDatabase = sDatabasePath & "\" & sDatabaseFileName
             If File.Exists(sConfidentialDatabase) = False Then
                 Throw New Exception("Missing control database: '" & sConfidentialDatabase & "'!")
@@ -1559,7 +1559,7 @@ nxt:
 
         If ApplicationState.RegExLibraryExists Then
 
-            sAccessRuntimeLauncher = "EFTAccessRuntimeLocation.txt"
+            sAccessRuntimeLauncher = ApplicationState.RuntimeLocationFileName
 
             sSys32AppendPath = ApplicationState.ApplicationFolder & "\" & sAccessRuntimeLauncher
             If Not sAccessRuntimeLauncher.Length > 0 OrElse Not File.Exists(sSys32AppendPath) Then
@@ -1616,7 +1616,7 @@ nxt:
             End Try
 
         Else
-            sSysMsg = "Can't complete operation; RegEx Library Does NOT exist!"
+            sSysMsg = ApplicationState.RegExLibraryMissingMessage
             oUtil.SystemMessage(sSysMsg, clsLibraryEFT.Utilities.MsgTitle.Information, MessageBoxButtons.OK, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button1, False, "")
         End If
 
@@ -1736,7 +1736,7 @@ nxt:
                 oUtil.SystemMessage(sSysMsg, clsLibraryEFT.Utilities.MsgTitle.Error, MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, False, "")
             End Try
         Else
-            sSysMsg = "Can't complete operation; RegEx Library Does NOT exist!"
+            sSysMsg = ApplicationState.RegExLibraryMissingMessage
             oUtil.SystemMessage(sSysMsg, clsLibraryEFT.Utilities.MsgTitle.Information, MessageBoxButtons.OK, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button1, False, "")
         End If
 

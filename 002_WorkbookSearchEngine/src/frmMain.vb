@@ -84,7 +84,7 @@ Partial Public Class frmMain
                 Me.Cursor = Cursors.WaitCursor
                 Call StartProcessing()
             Else
-                Dim sMsg As String = "Can't complete operation; RegEx Library Does NOT exist!"
+                Dim sMsg As String = ApplicationState.RegExLibraryMissingMessage
                 o.SystemMessage(sMsg, clsLibraryEFT.Utilities.MsgTitle.Warning, _
                  MessageBoxButtons.OK, MessageBoxIcon.Warning, MessageBoxDefaultButton.Button1, _
                  False, "")
@@ -105,7 +105,7 @@ Partial Public Class frmMain
 
         Try
             Dim o As New clsLibraryEFT.Utilities
-            Dim sDbWorkspace As String = ApplicationState.ApplicationFolder & "\Workspace.mde"
+            Dim sDbWorkspace As String = ApplicationState.ApplicationFolder & "\" & ApplicationState.WorkspaceFileName
             ' The workspace file is checked before the prompt, so the user is not asked to confirm
             ' a delete that cannot run.
             If Not IO.File.Exists(sDbWorkspace) Then
