@@ -395,9 +395,7 @@ Public Class AutomationControl
         Dim strCNInfo As String
         Dim cnnOLEdb As OleDb.OleDbConnection = Nothing
         Dim cmdOLEdb As OleDb.OleDbCommand = Nothing
-        Dim intRows As Long
         Dim strSQL As String
-        Dim oReturnList As ArrayList = New ArrayList
 
         Try
             ClearError()
@@ -424,7 +422,7 @@ Public Class AutomationControl
                 strSQL = strSQL & " DELETE FROM {0}"
                 .CommandText = String.Format(strSQL, ControlTableName)
 
-                intRows = .ExecuteNonQuery '  ExecuteNonQuery Returns the number of rows affected by your action query (Insert, Update or Delete) 
+                .ExecuteNonQuery()
 
             End With
 
@@ -455,7 +453,6 @@ Public Class AutomationControl
         Dim cnnOLEdb As OleDb.OleDbConnection = Nothing
         Dim cmdOLEdb As OleDb.OleDbCommand = Nothing
         Dim strSQL As String
-        Dim intRows As Integer
 
         Try
             ClearError()
@@ -484,12 +481,11 @@ Public Class AutomationControl
                 ' OLE DB binds "?" by position, so the parameter name below is not used for
                 ' matching.
                 strSQL = strSQL & " VALUES(?)"
-                Dim strCommand As String = String.Format(strSQL, ControlTableName)
 
-                .CommandText = strCommand
+                .CommandText = String.Format(strSQL, ControlTableName)
                 .Parameters.AddWithValue("ProcessID", sProcessID)
 
-                intRows = .ExecuteNonQuery '  ExecuteNonQuery Returns the number of rows affected by your action query (Insert, Update or Delete)
+                .ExecuteNonQuery()
 
             End With
 

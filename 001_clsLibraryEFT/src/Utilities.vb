@@ -426,14 +426,11 @@ Public Class Utilities
                     msgBoxIcon = iMsgIcon
             End Select
 
-            Dim msgButtons As MessageBoxButtons = iMsgButtons
-
             If blnBeep Then Beep()
 
             ' The button the user pressed comes back as a DialogResult, for example Yes or No with
             ' YesNo buttons.
-            Dim iResponse As DialogResult = MessageBox.Show(sFormattedMessage, sMsgTitle, msgButtons, msgBoxIcon, iMsgDefButton)
-            Return iResponse
+            Return MessageBox.Show(sFormattedMessage, sMsgTitle, iMsgButtons, msgBoxIcon, iMsgDefButton)
 
         Catch ex As Exception
             Throw ex 'Unable to display message box
@@ -520,7 +517,6 @@ Public Class Utilities
         Dim PIDList As New ArrayList
 
         Dim varOwner(2) As Object
-        Dim oResult As Object
         Dim ProcessID As Integer
         Dim CIMV2SearchScope As System.Management.ManagementScope
         Dim CIMV2SearchClass As ManagementClass
@@ -547,7 +543,7 @@ Public Class Utilities
                 ' extension, as in "app.exe", or they never match.
                 If Array.IndexOf(pstrImageNameList, strProcessName) >= 0 Then
                     'It's one of our's, now's see if we started it...
-                    oResult = CIMV2SearchProcess.InvokeMethod("GetOwner", varOwner)
+                    CIMV2SearchProcess.InvokeMethod("GetOwner", varOwner)
 
                     ' When the owner cannot be read, this becomes "", which matches only an empty
                     ' pstrOwner.

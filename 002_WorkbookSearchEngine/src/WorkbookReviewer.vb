@@ -319,7 +319,7 @@ CloseWorkbook:
             dbCmd.CommandText = SQLStatement
             If pValue IsNot Nothing Then dbCmd.Parameters.AddWithValue("Value", pValue)
             Dim dbDR As OleDb.OleDbDataReader = dbCmd.ExecuteReader
-            Dim dtResults As DataTable = ReadDataReaderToTable(CType(dbDR, IDataReader))
+            Dim dtResults As DataTable = ReadDataReaderToTable(dbDR)
             dbDR.Close()
             dbCmd.Dispose()
             dbConnect.Close()
@@ -595,7 +595,6 @@ nxt:
     ''' </summary>
     Public Sub ClearRegExMatchLog()
 
-        Dim lResults As Integer
         Dim dbCmd As OleDb.OleDbCommand = Nothing
         Dim dbConnect As OleDb.OleDbConnection = Nothing
 
@@ -625,7 +624,7 @@ nxt:
             sDelete &= " DELETE FROM tblRegExMatchLog"
             sSQL = sDelete
             dbCmd.CommandText = sSQL
-            lResults = dbCmd.ExecuteNonQuery
+            dbCmd.ExecuteNonQuery()
         Catch oError As Exception
             Throw oError
         Finally
@@ -649,7 +648,6 @@ nxt:
     Public Sub SaveRegExMatchLog()
         'Log details of every regex match in the log table in the confidential database
 
-        Dim lResults As Integer
         Dim dbCmd As OleDb.OleDbCommand = Nothing
         Dim dbConnect As OleDb.OleDbConnection = Nothing
         Dim drMatches As DataRow
@@ -731,7 +729,7 @@ nxt:
                 For Each sValue As String In {sWorkbookName, sWorkbook, sModule, sProcedure, sPattern, sMatch, sMatchLong, sReviewType}
                     dbCmd.Parameters.AddWithValue("?", sValue.Replace("""", ""))
                 Next
-                lResults = dbCmd.ExecuteNonQuery
+                dbCmd.ExecuteNonQuery()
             Next
 
         Catch oError As Exception
@@ -757,7 +755,7 @@ nxt:
                 ' FinalReleaseComObject drops the wrapper's count to zero, so any other .NET
                 ' reference to the same object can no longer be used. Errors are ignored because
                 ' the object may already be released.
-                Dim lCount As Integer = Marshal.FinalReleaseComObject(oObject)
+                Marshal.FinalReleaseComObject(oObject)
             End If
         Catch
         Finally

@@ -138,7 +138,7 @@ Partial Public Class frmMain
                 ' loaded.
                 sSQL += " DELETE FROM tblAdHocPatterns"
                 oDbCommand.CommandText = sSQL
-                Dim iUpdated As Integer = oDbCommand.ExecuteNonQuery
+                oDbCommand.ExecuteNonQuery()
                 oDbConnection.Close()
 
                 ' This reloads the pattern boxes from the database so the UI no longer lists the
