@@ -25,7 +25,7 @@ Module AppStartup
   Public Sub RunApplication()
     Dim bLicenseIsDisabled As Boolean
     Dim oAppLog As AppLog = Nothing
-    Dim abSessionAutomation As clsLibraryEFT.AutomationControl
+    Dim oAutomationControl As clsLibraryEFT.AutomationControl
     Dim oErrorLog As ErrorLog = Nothing
     Dim fiLogFile As System.IO.FileInfo
     Dim fiExecutingAssembly As System.IO.FileInfo
@@ -172,17 +172,17 @@ Module AppStartup
         Return
       End If
 
-      abSessionAutomation = New clsLibraryEFT.AutomationControl
-      abSessionAutomation.ControlDBPathAndFile = ApplicationState.WorkspacePath
-      abSessionAutomation.ControlDBTable = ApplicationState.ProcessIdTableName
-      abSessionAutomation.ProcessName = ApplicationState.ExcelProcessName
+      oAutomationControl = New clsLibraryEFT.AutomationControl
+      oAutomationControl.ControlDBPathAndFile = ApplicationState.WorkspacePath
+      oAutomationControl.ControlDBTable = ApplicationState.ProcessIdTableName
+      oAutomationControl.ProcessName = ApplicationState.ExcelProcessName
       ' Closes excel processes whose IDs were saved in tblProcessIDs. A failure is thrown, then
       ' logged and rethrown by the handler below.
-      abSessionAutomation.KillSavedProcessIDs()
-      If Not abSessionAutomation.Success Then
-        Throw New System.Exception(message:=abSessionAutomation.LastErrorText)
+      oAutomationControl.KillSavedProcessIDs()
+      If Not oAutomationControl.Success Then
+        Throw New System.Exception(message:=oAutomationControl.LastErrorText)
       End If
-      abSessionAutomation = Nothing
+      oAutomationControl = Nothing
 
       sErrorMsg = String.Concat(AppName & " begun on machine: ", sMachineName, ".")
       oAppLog.Write(sErrorMsg, True)

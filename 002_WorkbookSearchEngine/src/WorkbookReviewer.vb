@@ -841,12 +841,12 @@ nxt:
     ''' Columns take their names and .NET types from the reader schema, and rows are copied by
     ''' ordinal with DBNull kept. A query with two columns of the same name throws on Columns.Add.
     ''' </summary>
-    Public Function ReadDataReaderToTable(wrt As IDataReader) As DataTable
+    Public Function ReadDataReaderToTable(oReader As IDataReader) As DataTable
 
-        Dim lSearchResults As DataTable
+        Dim dtResults As DataTable
         Dim i As Integer
-        Dim vSchemaTable As DataTable = wrt.GetSchemaTable
-        lSearchResults = New DataTable
+        Dim vSchemaTable As DataTable = oReader.GetSchemaTable
+        dtResults = New DataTable
         Dim oSQLColumn As DataColumn
         Dim sColumnName As String
         Dim oSchemaRow As DataRow
@@ -856,18 +856,18 @@ nxt:
             oSchemaRow = vSchemaTable.Rows(i)
             sColumnName = CStr(oSchemaRow.Item("ColumnName"))
             oSQLColumn = New DataColumn(sColumnName, CType(oSchemaRow.Item("DataType"), System.Type))
-            lSearchResults.Columns.Add(oSQLColumn)
+            dtResults.Columns.Add(oSQLColumn)
         Next i
 
-        While wrt.Read()
-            vTableRow = lSearchResults.NewRow
-            For i = 0 To wrt.FieldCount - 1
-                vTableRow(i) = wrt.GetValue(i)
+        While oReader.Read()
+            vTableRow = dtResults.NewRow
+            For i = 0 To oReader.FieldCount - 1
+                vTableRow(i) = oReader.GetValue(i)
             Next i
-            lSearchResults.Rows.Add(vTableRow)
+            dtResults.Rows.Add(vTableRow)
         End While
 
-        Return lSearchResults
+        Return dtResults
 
     End Function
 
